@@ -1,0 +1,3 @@
+Public Class fm_konfiguracja_bazy_tmp
+
+End Class
