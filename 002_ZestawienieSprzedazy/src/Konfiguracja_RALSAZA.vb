@@ -1038,7 +1038,7 @@ Public Class Konfiguracja_RALSAZA
         End If
     End Sub
 
-    Public Shared Function ZakodujParametry(Parametry() As String) As String
+    Public Shared Function ZakodujParametry(ParamArray Parametry() As String) As String
 
         ' Joins values with the two-character separator Chr(&HFE)+Chr(&HFB). Example: {"a","b"}
         ' gives "a", the separator, "b". An empty array gives "". Values must not contain the

@@ -314,7 +314,7 @@ Public Class UpdateProgramVersion
                 wc.Credentials = New NetworkCredential(WWWLogin, WWWPassword)
             End If
             wc.DownloadFile(urlDownload, downinfo.LocalFileName)
-            Dim md5 As New Security.Cryptography.MD5CryptoServiceProvider()
+            Dim md5 As New System.Security.Cryptography.MD5CryptoServiceProvider()
             Dim fileBytes As Byte() = File.ReadAllBytes(downinfo.LocalFileName)
             Dim md5Data As Byte() = md5.ComputeHash(fileBytes)
             downinfo.FileMD5 = ""
