@@ -6,7 +6,6 @@ Imports System.Data.SqlClient
 Imports ADODB
 Imports System.Math
 Imports OfficeOpenXml
-Imports OfficeOpenXml.ExcelPackage
 Imports OfficeOpenXml.Style
 Imports ZestawienieSprzedazy.ReportConstructorSummaryEx
 Imports System.Drawing.Printing
