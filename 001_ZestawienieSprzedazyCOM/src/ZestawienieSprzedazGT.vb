@@ -72,7 +72,7 @@ Public Class ZestawienieSprzedazGT
             ' instalacja pod 64
             lpath = DllFileName("ZestawienieSprzedazy_COM.ZestawienieSprzedazGT")
             ' The program must sit in the same folder as the registered DLL file.
-            lpath = System.IO.Path.GetDirectoryName(lpath) & "\" & lProgName
+            lpath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(lpath), lProgName)
 
             ' sprawdzenie, czy uruchomiony program
             For Each p As System.Diagnostics.Process In System.Diagnostics.Process.GetProcesses
