@@ -65,8 +65,7 @@ Public Class RALSAZALicense
 End Class
 
 ''' <summary>
-''' Okno z informacją o wersji próbnej. Znaczniki tekstu: &lt;cr&gt; nowa linia, &lt;b&gt;...&lt;/b&gt; pogrubienie,
-''' &lt;c&gt; wyśrodkowanie.
+''' Okno z informacją o wersji próbnej; znaczniki &lt;c&gt;, &lt;b&gt;, &lt;cr&gt; rysuje FlexibleMessageBox.
 ''' </summary>
 Public Class RALSAZADemoInfo
 
@@ -75,40 +74,8 @@ Public Class RALSAZADemoInfo
     ''' </summary>
     Public Shared Function DemoInfoMsgBox(conn As SqlConnection, ProgramId As Integer, Tekst As String, TylkoOK As Boolean,
                                           Opcja5 As Boolean, Opcja6 As Boolean, Opcja7 As Boolean) As DialogResult
-        Const W As Integer = 420
-        Dim Srodek As Boolean = Tekst.Contains("<c>")
-        Dim Pogrubienie As Boolean = False
-        Dim y As Integer = 16
-        Using fm As New Form With {.Text = "Informacja", .FormBorderStyle = FormBorderStyle.FixedDialog, .MaximizeBox = False,
-                                   .MinimizeBox = False, .ShowInTaskbar = False, .StartPosition = FormStartPosition.CenterScreen}
-            For Each linia As String In Tekst.Replace("<c>", "").Split(New String() {"<cr>"}, StringSplitOptions.None)
-                ' Linia jest pogrubiona, gdy pogrubienie trwa na jej początku albo się w niej zaczyna.
-                Dim Pogr As Boolean = Pogrubienie OrElse linia.Contains("<b>")
-                If linia.Contains("<b>") Then Pogrubienie = True
-                If linia.Contains("</b>") Then Pogrubienie = linia.LastIndexOf("<b>") > linia.LastIndexOf("</b>")
-                Dim lbl As New Label With {.Text = linia.Replace("<b>", "").Replace("</b>", ""), .AutoSize = False,
-                                           .TextAlign = If(Srodek, ContentAlignment.TopCenter, ContentAlignment.TopLeft)}
-                lbl.Font = New Font(fm.Font, If(Pogr, FontStyle.Bold, FontStyle.Regular))
-                lbl.Size = New Size(W, TextRenderer.MeasureText(lbl.Text, lbl.Font, New Size(W, 0), TextFormatFlags.WordBreak).Height + 4)
-                lbl.Location = New Point(16, y)
-                y += lbl.Height + 4
-                fm.Controls.Add(lbl)
-            Next
-            Dim bt_ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Width = 75}
-            fm.Controls.Add(bt_ok)
-            fm.AcceptButton = bt_ok
-            If TylkoOK Then
-                bt_ok.Location = New Point(16 + (W - 75) \ 2, y + 12)
-            Else
-                Dim bt_anuluj As New Button With {.Text = "Anuluj", .DialogResult = DialogResult.Cancel, .Width = 75}
-                bt_ok.Location = New Point(16 + W \ 2 - 80, y + 12)
-                bt_anuluj.Location = New Point(16 + W \ 2 + 5, y + 12)
-                fm.Controls.Add(bt_anuluj)
-                fm.CancelButton = bt_anuluj
-            End If
-            fm.ClientSize = New Size(W + 32, y + 50)
-            Return fm.ShowDialog()
-        End Using
+        Return JR.Utils.GUI.Forms.FlexibleMessageBox.Show(Tekst, "Informacja", If(TylkoOK, MessageBoxButtons.OK, MessageBoxButtons.OKCancel),
+                                                          MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
     End Function
 
 End Class
