@@ -1683,12 +1683,12 @@ Partial Public Class Form1
                         For Each pwl In pola_wl
                             If pwl.TypPola > 0 OrElse (pwl.IDPola >= 10 AndAlso pwl.IDPola < 20) Then
                                 dgv.Columns(pwl.PoleSQL).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
-                                ' A hidden column gets width 1. A visible one takes TypPola as
-                                ' its width.
-                                dgv.Columns(pwl.PoleSQL).Width = If(pwl.TypPola >= 0, Math.Abs(pwl.TypPola), 1)
+                                ' A hidden column gets the least width (5; Mono throws below it,
+                                ' .NET raises 1 to it). A visible one takes TypPola as its width.
+                                dgv.Columns(pwl.PoleSQL).Width = If(pwl.TypPola >= 0, Math.Abs(pwl.TypPola), 5)
                                 dgv.Columns(pwl.PoleSQL).Visible = pwl.TypPola >= 0
                                 dgv.Columns(pwl.PoleSQL).HeaderText = pwl.NazwaPola
-                                dgv2.Columns(pwl.PoleSQL).Width = If(pwl.TypPola >= 0, Math.Abs(pwl.TypPola), 1)
+                                dgv2.Columns(pwl.PoleSQL).Width = If(pwl.TypPola >= 0, Math.Abs(pwl.TypPola), 5)
                                 dgv2.Columns(pwl.PoleSQL).Visible = pwl.TypPola >= 0
 
                                 If pwl.PoleSQL.Contains("pwd_Data") OrElse pwl.PoleSQL.Contains("dok_Data") Then
@@ -1725,7 +1725,7 @@ Partial Public Class Form1
                                 End If
 
                             Case 2, 3, 4, 7, 8, 9, 11, 12, 13, 14
-                                dgv.Sort(dgv.Columns("adr_nazwa"), ComponentModel.ListSortDirection.Ascending)
+                                dgv.Sort(dgv.Columns("adr_Nazwa"), ComponentModel.ListSortDirection.Ascending)
                                 uzywaneKolumnySuma = "adr_nazwa"
                         End Select
 
@@ -1744,10 +1744,10 @@ Partial Public Class Form1
                         ' For cases 10 and 11, period 0's net and quantity columns are hidden.
                         If cmb_co_liczyc_ID = 10 OrElse cmb_co_liczyc_ID = 11 Then
 
-                            dgv.Columns("Netto0").Visible = False
-                            dgv.Columns("Ilosc0").Visible = False
-                            dgv2.Columns("Netto0").Visible = False
-                            dgv2.Columns("Ilosc0").Visible = False
+                            dgv.Columns("netto0").Visible = False
+                            dgv.Columns("ilosc0").Visible = False
+                            dgv2.Columns("netto0").Visible = False
+                            dgv2.Columns("ilosc0").Visible = False
                         End If
 
                         If (Not (cmb_co_liczyc_ID = 11 OrElse cmb_co_liczyc_ID = 10)) AndAlso ch_ilosci.Checked AndAlso ch_StanMag.Checked Then
@@ -2519,7 +2519,7 @@ Partial Public Class Form1
                             End If
 
                             If Not OpcKategoria.IsDowolneChecked Then
-                                sql_Where &= " AND ISNULL (V.dok_KatId, 0) IN (" & OpcKategoria.ZaznaczoneIdSQLStr & ") " & NewLine(1)
+                                sql_Where &= " AND ISNULL (D.dok_KatId, 0) IN (" & OpcKategoria.ZaznaczoneIdSQLStr & ") " & NewLine(1)
                             End If
 
                             If Not OpcKhCecha.IsDowolneChecked Then
@@ -3794,10 +3794,10 @@ Partial Public Class Form1
         ' proportions.
         fmZdj.Size = New Size(w, w)
         fmZdj.TopMost = True
-        ' ShowDialog runs the photo window's message loop on this worker thread and blocks until
-        ' the window closes. Every access to fmZdj from the UI thread must therefore go through
-        ' Invoke.
-        fmZdj.ShowDialog()
+        ' Application.Run runs the photo window's message loop on this worker thread and blocks until
+        ' the window closes (ShowDialog would disable the main window on Mono). Every access to fmZdj
+        ' from the UI thread must therefore go through Invoke.
+        Application.Run(fmZdj)
         fmZdj.Close()
         fmZdj.Dispose()
         fmZdj = Nothing
@@ -4808,10 +4808,10 @@ Partial Public Class Form1
             num_PominPlatnoscDni.Value = If(k.VInt7 <= 999 AndAlso k.VInt7 >= 0, k.VInt7, 0)
         End If
 
-        If k.VInt10 < 1 Or k.VInt10 > 2 Then
-            cmbM_PlatnoscDok.WybierzOpcjeID(1)
+        If k.VInt10 < 1 Or k.VInt10 > 3 Then
+            cmbM_Okres.WybierzOpcjeID(1)
         Else
-            cmbM_PlatnoscDok.WybierzOpcjeID(k.VInt10)
+            cmbM_Okres.WybierzOpcjeID(k.VInt10)
         End If
 
         If k.VInt8 < 1 Or k.VInt8 > 3 Then
