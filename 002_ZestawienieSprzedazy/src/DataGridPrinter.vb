@@ -53,30 +53,41 @@ Public Class DataGridPrinter
 
     Private Sub Dokument_PrintPage(sender As Object, e As PrintPageEventArgs) Handles Dokument.PrintPage
         Dim g As Graphics = e.Graphics
-        Dim obszar As Rectangle = e.MarginBounds
+        ' Na drukarce rysowanie w punktach: libgdiplus (Mono) kładzie tam tekst zawsze w punktach
+        ' (w podglądzie w jednostkach strony, czyli setnych cala).
+        Dim j As Single = 1
+        If Not Dokument.PrintController.IsPreview Then
+            g.PageUnit = GraphicsUnit.Point
+            j = 0.72F
+        End If
+        Dim m As Rectangle = e.MarginBounds
+        Dim obszar As New Rectangle(CInt(m.X * j), CInt(m.Y * j), CInt(m.Width * j), CInt(m.Height * j))
         Dim szerokosc As Single = Kolumny.Sum(Function(k) k.Width)
-        Dim skala As Single = 1
-        If szerokosc > obszar.Width Then skala = obszar.Width / szerokosc
+        Dim skala As Single = j
+        If szerokosc * skala > obszar.Width Then skala = obszar.Width / szerokosc
+        ' Tekst zwężany razem z kolumnami, żeby liczby nie były ucinane.
+        Dim wSkali = Function(f As Font) If(skala < j, New Font(f.FontFamily, f.SizeInPoints * skala / j, f.Style, GraphicsUnit.Point), f)
         Dim x0 As Single = obszar.Left
         If CenterOnPage Then x0 += (obszar.Width - szerokosc * skala) / 2
         Dim y As Single = obszar.Top
 
         ' Tytuł na każdej stronie
-        Using sf As New StringFormat With {.Alignment = StringAlignment.Center}, pedzel As New SolidBrush(TitleForeColor)
+        ' NoClip w każdym StringFormat: bez niego libgdiplus (Mono) gubi na stronie drukarki tekst pisany w prostokącie.
+        Using sf As New StringFormat With {.Alignment = StringAlignment.Center, .FormatFlags = StringFormatFlags.NoClip}, pedzel As New SolidBrush(TitleForeColor)
             Dim h As Single = g.MeasureString(Title, TitleFont, obszar.Width, sf).Height
             g.DrawString(Title, TitleFont, pedzel, New RectangleF(obszar.Left, y, obszar.Width, h), sf)
             y += h + 10
         End Using
 
         ' Nagłówki kolumn
-        Dim czcionkaNagl As Font = If(Grid.ColumnHeadersDefaultCellStyle.Font, Grid.Font)
+        Dim czcionkaNagl As Font = wSkali(If(Grid.ColumnHeadersDefaultCellStyle.Font, Grid.Font))
         Dim wysNagl As Single = czcionkaNagl.GetHeight(g) * 2 + 4
         Dim x As Single = x0
         For Each k In Kolumny
             Dim r As New RectangleF(x, y, k.Width * skala, wysNagl)
             g.FillRectangle(Brushes.LightGray, r)
             g.DrawRectangle(Pens.Black, r.X, r.Y, r.Width, r.Height)
-            Using sf As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
+            Using sf As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoClip}
                 g.DrawString(k.HeaderText, czcionkaNagl, Brushes.Black, r, sf)
             End Using
             x += r.Width
@@ -87,7 +98,7 @@ Public Class DataGridPrinter
         While NrWiersza < Grid.Rows.Count
             Dim w As DataGridViewRow = Grid.Rows(NrWiersza)
             If w.Visible AndAlso Not w.IsNewRow Then
-                Dim czcionka As Font = If(w.InheritedStyle.Font, Grid.Font)
+                Dim czcionka As Font = wSkali(If(w.InheritedStyle.Font, Grid.Font))
                 Dim wys As Single = czcionka.GetHeight(g) + 4
                 If y + wys > obszar.Bottom Then
                     e.HasMorePages = True
@@ -104,14 +115,14 @@ Public Class DataGridPrinter
                         End Using
                     End If
                     g.DrawRectangle(Pens.Gray, r.X, r.Y, r.Width, r.Height)
-                    Using sf As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoWrap}
+                    Using sf As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip}
                         Select Case styl.Alignment
                             Case DataGridViewContentAlignment.TopRight, DataGridViewContentAlignment.MiddleRight, DataGridViewContentAlignment.BottomRight
                                 sf.Alignment = StringAlignment.Far
                             Case DataGridViewContentAlignment.TopCenter, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.BottomCenter
                                 sf.Alignment = StringAlignment.Center
                         End Select
-                        g.DrawString(Convert.ToString(kom.FormattedValue), If(styl.Font, czcionka), Brushes.Black, r, sf)
+                        g.DrawString(Convert.ToString(kom.FormattedValue), If(styl.Font Is Nothing, czcionka, wSkali(styl.Font)), Brushes.Black, r, sf)
                     End Using
                     x += r.Width
                 Next
