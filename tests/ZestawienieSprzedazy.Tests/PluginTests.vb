@@ -66,13 +66,14 @@ Public Class PluginTests
                                      End While
                                  End Sub)
         lWatek.IsBackground = True
+        Komunikaty.Clear() ' the start fixture's timer, once started by another test, may close a box first
         lWatek.Start()
         Try
             Return GT_COM.GTConnection(New Dane With {.Cnn = pCnn, .Uzytkownik = pUzytkownik, .Prg = pPrg, .Wersja = pWersja})
         Finally
             lKoniec = True
             lWatek.Join()
-            pKomunikaty = lTeksty
+            pKomunikaty = lTeksty & String.Join("|", Komunikaty)
         End Try
     End Function
 
