@@ -147,6 +147,8 @@ Public Class GT_KhList
         Application.DoEvents()
 
         InitializeComponent()
+        ' Mono's grid binds anew, rebuilding its columns, when its handle is made: it is made here, before the first load.
+        Dim UchwytDgv As IntPtr = dgv_dok.Handle
 
         KhUwagiWidoczne = UwagiWidoczne
         ' The status column is shown only when blocked partners can be loaded at all.
@@ -474,6 +476,7 @@ Public Class GT_KhList
         ' In multi mode the result is the ticked rows. In single mode it is the highlighted row.
         If KhMultiWybor Then
             ' Wybór multi-kontraktowników
+            dgv_dok.BindingContext(DtKh).EndCurrentEdit() ' Mono's grid leaves its current row in edit, where Select does not see a tick
             Dim wyniki() As DataRow = DtKh.Select("Zaznacz=1")
 
             ' Ticks are read from DtKh itself, not from its DefaultView. Rows hidden by the F8
@@ -929,8 +932,9 @@ Public Class GT_KhList
         Dim ImageP As Integer
         '
         ' Jeżeli widocznaKolumna kol Flagi
-        If e.ColumnIndex = dgv_dok.Columns("flw").Index Then
+        If e.ColumnIndex = dgv_dok.Columns("FLW").Index Then
             Dim rkh As DataGridViewRow = dgv_dok.Rows(e.RowIndex)
+            e.Value = FlagaImage(0) ' blank: .NET paints a null image cell empty, Mono's grid cannot paint it
             '
             If Not IsDBNull(rkh.Cells("flg_Numer").Value) AndAlso rkh.Cells("flg_Numer").Value > 0 Then
                 e.Value = FlagaImage(dgv_dok.Rows(e.RowIndex).Cells("flg_Numer").Value Mod 100)
@@ -1111,6 +1115,8 @@ Public Class GT_KhList
             End If
             '
             dgv_dok.DataSource = Nothing
+            dgv_dok.Columns.Clear() ' on Mono the image columns added below stay after DataSource = Nothing
+            DtKh.DefaultView.RowFilter = "" ' a filter left bound to the columns cleared below fails the load; it is set again below
             ' Clearing rows and columns rebuilds DtKh from the new query. Every tick is lost on
             ' each refresh, because the SELECT always returns Zaznacz as a literal 0. Changing any
             ' filter link, pressing F5 or clicking Odśwież therefore starts the selection over.
@@ -1135,6 +1141,10 @@ Public Class GT_KhList
             If sql_Select(Form1.Myconn.SqlConn, True, DtKh, SQLExec, "Błąd przygotowania tabeli kontrahentów", Nothing, 1500, Nothing) Then
                 ' Buduje właściwości GRID
                 dgv_dok.DataSource = DtKh   'Ilosc dokumentów
+                ' .NET makes an image column for each Byte() placeholder column (Status, Typ, Rodzaj, FLW); Mono's grid makes none.
+                For Each Kolumna As DataColumn In DtKh.Columns
+                    If dgv_dok.Columns(Kolumna.ColumnName) Is Nothing Then dgv_dok.Columns.Insert(Kolumna.Ordinal, New DataGridViewImageColumn With {.Name = Kolumna.ColumnName, .DataPropertyName = Kolumna.ColumnName})
+                Next
                 ' The count includes the "(brak)" and "(dowolny)" rows. The last placeholder is 0,
                 ' so an empty list shows 0.
                 lb_IloscKh.Text = "Ilość kontrahentów: " & DtKh.Rows.Count.ToString("### ### ### ### ##0")
@@ -1257,14 +1267,14 @@ Public Class GT_KhList
                 '
                 ' flagi kontrahentów
                 If KhFlagiWidoczne Then
-                    dgv_dok.Columns("flw").Visible = True
-                    dgv_dok.Columns("flw").HeaderText = "FW"
-                    dgv_dok.Columns("flw").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
-                    dgv_dok.Columns("flw").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-                    dgv_dok.Columns("flw").DefaultCellStyle.NullValue = Nothing
-                    dgv_dok.Columns("flw").Resizable = DataGridViewTriState.NotSet
-                    dgv_dok.Columns("flw").Width = 30
-                    dgv_dok.Columns("flw").DisplayIndex = i
+                    dgv_dok.Columns("FLW").Visible = True
+                    dgv_dok.Columns("FLW").HeaderText = "FW"
+                    dgv_dok.Columns("FLW").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                    dgv_dok.Columns("FLW").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
+                    dgv_dok.Columns("FLW").DefaultCellStyle.NullValue = Nothing
+                    dgv_dok.Columns("FLW").Resizable = DataGridViewTriState.NotSet
+                    dgv_dok.Columns("FLW").Width = 30
+                    dgv_dok.Columns("FLW").DisplayIndex = i
                 End If
                 '
                 ' Odblokoj przestwienie i przeliczanie grida

@@ -157,6 +157,7 @@ Public Class GT_TwList
         ZaznaczoneTw.Clear()
         If TwMultiWybor Then
             ' jeżeli multiSelect dla faktur, to sprawdzane jest zaznaczenie checboxa
+            dgv_dok.BindingContext(DtTw).EndCurrentEdit() ' Mono's grid leaves its current row in edit, where Select does not see a tick
             For Each ZewRow2 As DataRow In DtTw.Select("Zaznacz=1")
                 FakWyb = New StrTwResult With {
                     .twId = CInt(ZewRow2("tw_id")),
@@ -520,11 +521,12 @@ Public Class GT_TwList
     Private Sub dgv_dok_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles dgv_dok.CellFormatting
         ' formatowanie komórek w DGV
         Dim ToolTipText As String = ""
-        If e.ColumnIndex = dgv_dok.Columns("flw").Index Then
+        If e.ColumnIndex = dgv_dok.Columns("FLW").Index Then
             With dgv_dok.Rows(e.RowIndex)
+                e.Value = FlagaImage(0) ' blank: .NET paints a null image cell empty, Mono's grid cannot paint it
                 If Not IsDBNull(.Cells("flg_Numer").Value) AndAlso .Cells("flg_Numer").Value > 0 Then
                     ' Mod 100 keeps the index inside FlagaImage(0..100); flag number 105 uses
-                    ' image 5. Rows with no flag have flg_Numer -1 and get no image.
+                    ' image 5. Rows with no flag have flg_Numer -1 and get the blank image 0.
                     e.Value = FlagaImage(dgv_dok.Rows(e.RowIndex).Cells("flg_Numer").Value Mod 100)
                     ToolTipText = .Cells("flg_Text").Value.ToString.Trim
                     ' A non-empty flag comment replaces the flag text as the tooltip.
@@ -604,6 +606,8 @@ Public Class GT_TwList
         LWinForm.Cursor = Cursors.WaitCursor
         Application.DoEvents()
         InitializeComponent()
+        ' Mono's grid binds anew, rebuilding its columns, when its handle is made: it is made here, before the first load.
+        Dim UchwytDgv As IntPtr = dgv_dok.Handle
         TwOpisWidoczny = OpisWidoczny
         ' The status column is shown only when blocked products can appear.
         TwStatusWidoczny = Not TowaryAktywne
@@ -1033,6 +1037,8 @@ Public Class GT_TwList
         ' The grid is detached before the table's rows and columns are cleared, and sql_Select
         ' then fills a fresh schema. The column names used below must match the query aliases.
         dgv_dok.DataSource = Nothing
+        dgv_dok.Columns.Clear() ' on Mono the image columns added below stay after DataSource = Nothing
+        DtTw.DefaultView.RowFilter = "" ' a filter left bound to the columns cleared below fails the load; it is set again below
         DtTw.Clear()
         DtTw.Rows.Clear()
         DtTw.Columns.Clear()
@@ -1055,6 +1061,10 @@ Public Class GT_TwList
         If sql_Select(Form1.Myconn.SqlConn, True, DtTw, SZapytanie, "Błąd przygotowania tabeli towarów", Nothing, 1500, Nothing) Then
 
             dgv_dok.DataSource = DtTw
+            ' .NET makes an image column for each Byte() placeholder column (Status, Typ, Rodzaj, FLW); Mono's grid makes none.
+            For Each Kolumna As DataColumn In DtTw.Columns
+                If dgv_dok.Columns(Kolumna.ColumnName) Is Nothing Then dgv_dok.Columns.Insert(Kolumna.Ordinal, New DataGridViewImageColumn With {.Name = Kolumna.ColumnName, .DataPropertyName = Kolumna.ColumnName})
+            Next
             ' The spaces in the format group the digits: 12345 shows as "12 345" and 0 as "0".
             lb_IloscTw.Text = "Ilość towarów: " + DtTw.Rows.Count.ToString("### ### ### ### ##0")
 
@@ -1124,14 +1134,14 @@ Public Class GT_TwList
                 dgv_dok.Columns("Opis").DisplayIndex = gf : gf += 1
             End If
             If TwFlagiWidoczne Then
-                dgv_dok.Columns("flw").Visible = True
-                dgv_dok.Columns("flw").HeaderText = "FW"
-                dgv_dok.Columns("flw").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
-                dgv_dok.Columns("flw").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-                dgv_dok.Columns("flw").DefaultCellStyle.NullValue = Nothing
-                dgv_dok.Columns("flw").Resizable = DataGridViewTriState.NotSet
-                dgv_dok.Columns("flw").Width = 30
-                dgv_dok.Columns("flw").DisplayIndex = gf
+                dgv_dok.Columns("FLW").Visible = True
+                dgv_dok.Columns("FLW").HeaderText = "FW"
+                dgv_dok.Columns("FLW").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                dgv_dok.Columns("FLW").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
+                dgv_dok.Columns("FLW").DefaultCellStyle.NullValue = Nothing
+                dgv_dok.Columns("FLW").Resizable = DataGridViewTriState.NotSet
+                dgv_dok.Columns("FLW").Width = 30
+                dgv_dok.Columns("FLW").DisplayIndex = gf
             End If
 
             PrgInit = True
