@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The pick lists of contractors (GT_KhList) and products (GT_TwList), opened by the link of a Wybor_OpcjiKhTw: the
 ''' main window's chosen companies (lk_Kontrahent, OpcFirma) filter Wylicz by the contractors ticked in the list
@@ -13,7 +11,7 @@ Public Class ListyTests
     ''' the list first. A failure inside odpowiedz closes the list and is thrown here.
     ''' </summary>
     Private Shared Sub KliknijLink(lk As LinkLabel, odpowiedz As Action(Of Form))
-        Dim zegarStartu = CType(GetType(Start).GetField("_Zegar", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Timer)
+        Dim zegarStartu = Start.Zegar
         Dim obsluzone As New HashSet(Of Form)
         Dim blad As Exception = Nothing
         Dim zegar As New Timer With {.Interval = 50}
@@ -61,10 +59,6 @@ Public Class ListyTests
 
     <Fact>
     Public Sub Kontrahenci_WybraniZListy_FiltrujaZestawienie()
-        ' A form left open by a failed test would share DTwynik with this one.
-        For Each stary In Application.OpenForms.OfType(Of Form1).ToList
-            stary.Close()
-        Next
         Dim f = Uruchom()
         f.LOkres.ZmienOkresWyswietlany(enumWyborDatyOkresyZst.DowolnyOkres, #2024-01-01#, #2024-11-15#)
         f.OpcMag.ZaznaczID(-1)

@@ -12,13 +12,21 @@ Public Module Start
     Public ReadOnly Komunikaty As New List(Of String)
     Private Uzytkownik, Haslo As String
     Private ReadOnly Obsluzone As New HashSet(Of Form)
-    Private WithEvents Zegar As New Timer With {.Interval = 100}
+    Friend WithEvents Zegar As New Timer With {.Interval = 100}
 
     Public Function Uruchom(Optional Uzytkownik As String = "Szef", Optional Haslo As String = "szef1") As Form1
         Start.Uzytkownik = Uzytkownik
         Start.Haslo = Haslo
         Komunikaty.Clear()
         Zegar.Start()
+        ' As in a fresh process: init_form appends to Form1's Shared column lists, and a form left open by a failed test
+        ' would share DTwynik with this one.
+        For Each p In GetType(Form1).GetFields(BindingFlags.Public Or BindingFlags.Static).Where(Function(x) x.FieldType Is GetType(List(Of PolaWlasne)))
+            p.GetValue(Nothing).Clear()
+        Next
+        For Each stary In Application.OpenForms.OfType(Of Form1).ToList
+            stary.Close()
+        Next
         Dim f As New Form1
         f.Show()
         Application.DoEvents()

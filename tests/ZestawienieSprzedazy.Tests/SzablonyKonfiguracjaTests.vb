@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports System.IO
-Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
@@ -17,7 +16,7 @@ Public Class SzablonyKonfiguracjaTests
     ''' no tick inside a tick: an answer whose click opens another window must post that click (BeginInvoke).
     ''' </summary>
     Private Shared Sub KliknijIOdpowiedz(c As Object, odpowiedz As Func(Of Form, Boolean))
-        Dim zegarStartu = CType(GetType(Start).GetField("_Zegar", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Windows.Forms.Timer)
+        Dim zegarStartu = Start.Zegar
         Dim obsluzone As New HashSet(Of Form)
         Dim proby As Integer = 0
         Dim zegar As New Windows.Forms.Timer With {.Interval = 50}
@@ -207,21 +206,13 @@ Public Class SzablonyKonfiguracjaTests
         End Try
     End Sub
 
-    ''' <summary>The column lists are Shared and init_form appends to them: a fresh process starts them empty.</summary>
-    Private Shared Function UruchomOdNowa() As Form1
-        For Each p In GetType(Form1).GetFields(BindingFlags.Public Or BindingFlags.Static).Where(Function(x) x.FieldType Is GetType(List(Of PolaWlasne)))
-            p.GetValue(Nothing).Clear()
-        Next
-        Return Uruchom()
-    End Function
-
     Private Shared Function Widoczne(pola As List(Of PolaWlasne), nazwa As String) As Boolean
         Return pola.First(Function(p) p.NazwaPola = nazwa).TypPola > 0
     End Function
 
     <Fact>
     Public Sub Konfiguracja_ZapisanaWOknie_ObowiazujeOdNastepnegoStartu()
-        Dim f = UruchomOdNowa()
+        Dim f = Uruchom()
         Dim kolumny = "konf_int1, konf_bool1, konf_str6, konf_str7, konf_strL8, konf_strL9, konf_strL10"
         Dim przed As New DataTable
         Assert.True(sql_Select(Form1.Myconn.SqlConn, True, przed, "SELECT " & kolumny & " FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=13 AND konf_konfId=0", Nothing, Nothing, 30, Nothing))
@@ -242,7 +233,7 @@ Public Class SzablonyKonfiguracjaTests
                               End Function)
             f.Close()
 
-            f = UruchomOdNowa()
+            f = Uruchom()
             Assert.True(f.ch_koloruj.Checked)
             Assert.True(Widoczne(Form1.KhPola, "NIP") AndAlso Widoczne(Form1.TwPola, "Gwarancja (mies.)"))
             Assert.Equal(2, Form1.konf.VInt1) ' sl_CechaTw 2 = Transport

@@ -9,10 +9,6 @@ Public Class WynikTests
 
     ''' <summary>co: the menu entry of "Zestawienie liczone dla ..." (1 contractors, 2 products, 5 products by feature).</summary>
     Private Function Wylicz(co As Integer, Optional koloruj As Boolean = False) As Form1
-        ' The column lists are Shared and init_form appends to them: a fresh process starts them empty.
-        For Each p In GetType(Form1).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Where(Function(x) x.FieldType Is GetType(List(Of PolaWlasne)))
-            p.GetValue(Nothing).Clear()
-        Next
         Dim f = Uruchom()
         f.LOkres.ZmienOkresWyswietlany(enumWyborDatyOkresyZst.DowolnyOkres, #2024-01-01#, #2024-11-15#)
         f.OpcMag.ZaznaczID(-1) ' warehouse "dowolny", as picked in the lk_mag menu

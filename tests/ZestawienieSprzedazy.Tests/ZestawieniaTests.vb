@@ -12,14 +12,6 @@ Public Class ZestawieniaTests
     End Sub
 
     Private Shared Function Otworz(rodzaj As String, podzial As String) As Form1
-        ' The column lists are Shared and init_form appends to them: a fresh process starts them empty.
-        For Each p In GetType(Form1).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Where(Function(x) x.FieldType Is GetType(List(Of PolaWlasne)))
-            p.GetValue(Nothing).Clear()
-        Next
-        ' A form left open by a failed test would share DTwynik with this one.
-        For Each stary In Application.OpenForms.OfType(Of Form1).ToList
-            stary.Close()
-        Next
         Dim f = Uruchom()
         f.LOkres.ZmienOkresWyswietlany(enumWyborDatyOkresyZst.DowolnyOkres, #2024-01-01#, #2024-11-15#)
         f.OpcMag.ZaznaczID(-1)
