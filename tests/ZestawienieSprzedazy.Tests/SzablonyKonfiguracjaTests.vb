@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.IO
 Imports System.Threading
 
@@ -128,11 +127,6 @@ Public Class SzablonyKonfiguracjaTests
 
     <Fact>
     Public Sub Szablon_ZapisanyIOtwartyPoRestarcie_PrzywracaKazdyWybor_PotemSkasowany()
-        ' The program expects a Polish system: only under a Polish culture are VB's Chr(&HFE)/Chr(&HFB) separators (and
-        ' Chr(253)) characters of code page 1250, in which the Polish collation keeps VARCHAR (under C.UTF-8 they turn
-        ' into "?" and the saved template no longer opens).
-        Dim kultura = Thread.CurrentThread.CurrentCulture
-        Thread.CurrentThread.CurrentCulture = New CultureInfo("pl-PL")
         Dim nazwa = "Szablon testu źdźbło " & Guid.NewGuid.ToString("N").Substring(0, 6)
         Dim f = Uruchom()
         Dim licznikPrzed = Licznik()
@@ -156,7 +150,6 @@ Public Class SzablonyKonfiguracjaTests
                                                               KliknijPrzycisk(okno, "Tak"))) ' the question before deleting
             Assert.Equal(0, CInt(Wartosc("SELECT COUNT(*) AS w FROM dbo.ralsaza_konfiguracja WHERE konf_str1=@n", New SqlParameter("@n", nazwa))))
         Finally
-            Thread.CurrentThread.CurrentCulture = kultura
             Wykonaj("DELETE FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=13 AND konf_konfId>=15 AND konf_str1=@n", New SqlParameter("@n", nazwa))
             PrzywrocLicznik(licznikPrzed)
             f.Close()

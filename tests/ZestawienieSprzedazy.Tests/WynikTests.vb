@@ -37,8 +37,8 @@ Public Class WynikTests
         Assert.Equal(8, wiersze.Length) ' header, 6 products, totals
         Dim razem = Array.IndexOf(wiersze(0).Split(vbTab), "Razem okres")
         Assert.StartsWith("Symbol towaru" & vbTab & "Nazwa towaru", wiersze(0))
-        Assert.Equal("3,080.00", wiersze.First(Function(w) w.StartsWith("WIERTARKA" & vbTab & "Wiertarka udarowa 800W")).Split(vbTab)(razem))
-        Assert.Equal("7,930.00", wiersze(7).Split(vbTab)(razem))
+        Assert.Equal(3080D.ToString("###,###,###,##0.00"), wiersze.First(Function(w) w.StartsWith("WIERTARKA" & vbTab & "Wiertarka udarowa 800W")).Split(vbTab)(razem))
+        Assert.Equal(7930D.ToString("###,###,###,##0.00"), wiersze(7).Split(vbTab)(razem))
 
         Dim wiertarka As DataGridViewRow = f.dgv.Rows.Cast(Of DataGridViewRow).First(Function(w) w.Cells("adr_Symbol").Value = "WIERTARKA")
         f.dgv.ClearSelection()
