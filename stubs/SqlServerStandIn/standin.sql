@@ -1,11 +1,11 @@
-SET search_path = dbo, public;
-SET client_min_messages = warning;
 -- Stand-in for the ERP's SQL Server database (firma_demo), NOT the real thing: a PostgreSQL 15 script with the
 -- tables, views and functions the program reads, T-SQL compatibility objects and a small deterministic data set.
 -- Loaded by stubs/start-standin (psql -v ON_ERROR_STOP=1, role sa) into the current database; the program's
 -- T-SQL reaches it through the TDS front's rewrite. Everything is unquoted in schema dbo, so the program's
 -- mixed-case names fold to the same lower-case names. Only columns the program (or its stand-in classes) uses.
 -- Expected report figures for tests: comment block at the end of this file.
+SET search_path = dbo, public;
+SET client_min_messages = warning;
 
 DROP SCHEMA IF EXISTS dbo CASCADE;
 CREATE SCHEMA dbo;
