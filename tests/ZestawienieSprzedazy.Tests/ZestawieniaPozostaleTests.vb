@@ -184,6 +184,13 @@ Public Class ZestawieniaPozostaleTests
         f.Close()
     End Sub
 
+    Private Shared Sub NipPodmiotu(nip As String)
+        Using polecenie As New SqlCommand("UPDATE dbo.pd_Podmiot SET pd_NIP=@nip", Form1.Myconn.SqlConn)
+            polecenie.Parameters.AddWithValue("@nip", nip)
+            polecenie.ExecuteNonQuery()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Odmowy_NieLiczaIPokazujaPodpowiedz()
         Dim f = Otworz(9)
@@ -228,7 +235,12 @@ Public Class ZestawieniaPozostaleTests
             Odmowa("Przekroczone ograniczenia dat wersji DEMO")
             f.LOkres.ZmienOkresWyswietlany(enumWyborDatyOkresyZst.DowolnyOkres, #2024-01-01#, Form1.DemoDataMax)
             Assert.Equal(7930D, D(Wylicz(f)("Razem")("netto0")))
+            ' The demo company itself (its NIP is okNip) has no date limit.
+            NipPodmiotu(Form1.okNip)
+            f.LOkres.ZmienOkresWyswietlany(enumWyborDatyOkresyZst.DowolnyOkres, #2024-01-01#, Form1.DemoDataMax.AddDays(1))
+            Assert.Equal(7930D, D(Wylicz(f)("Razem")("netto0")))
         Finally
+            NipPodmiotu("526-10-20-333")
             Form1.Demo = False
         End Try
         f.Close()
