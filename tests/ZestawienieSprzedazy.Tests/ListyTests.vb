@@ -11,38 +11,25 @@ Public Class ListyTests
     ''' the list first. A failure inside odpowiedz closes the list and is thrown here.
     ''' </summary>
     Private Shared Sub KliknijLink(lk As LinkLabel, odpowiedz As Action(Of Form))
-        Dim zegarStartu = Start.Zegar
-        Dim obsluzone As New HashSet(Of Form)
         Dim blad As Exception = Nothing
-        Dim zegar As New Timer With {.Interval = 50}
-        AddHandler zegar.Tick,
-            Sub()
-                For Each okno In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal AndAlso o.Visible AndAlso obsluzone.Add(o)).ToList
-                    If TypeOf okno Is GT_KhList OrElse TypeOf okno Is GT_TwList Then
-                        ' Worked outside this tick, so that the tick can still close the messages the list shows.
-                        okno.BeginInvoke(Sub()
-                                             Try
-                                                 odpowiedz(okno)
-                                             Catch ex As Exception
-                                                 blad = ex
-                                             End Try
-                                             If okno.Visible Then okno.Close()
-                                         End Sub)
-                    Else
-                        Komunikaty.Add(okno.Text & ": " & String.Join(" ", okno.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                        okno.Close()
-                    End If
-                Next
-            End Sub
-        zegarStartu.Stop()
-        zegar.Start()
-        Try
-            Wywolaj(lk, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(lk.Links(0)))
-            Application.DoEvents()
-        Finally
-            zegar.Dispose()
-            zegarStartu.Start()
-        End Try
+        KliknijIOdpowiedz(Sub() Wywolaj(lk, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(lk.Links(0))),
+                          Function(okno)
+                              If TypeOf okno Is GT_KhList OrElse TypeOf okno Is GT_TwList Then
+                                  ' Worked outside this tick, so that the tick can still close the messages the list shows.
+                                  okno.BeginInvoke(Sub()
+                                                       Try
+                                                           odpowiedz(okno)
+                                                       Catch ex As Exception
+                                                           blad = ex
+                                                       End Try
+                                                       If okno.Visible Then okno.Close()
+                                                   End Sub)
+                              Else
+                                  Komunikaty.Add(okno.Text & ": " & String.Join(" ", okno.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                  okno.Close()
+                              End If
+                              Return True
+                          End Function)
         If blad IsNot Nothing Then Throw New Exception(String.Join(" | ", Komunikaty), blad)
     End Sub
 

@@ -12,7 +12,7 @@ Public Module Start
     Public ReadOnly Komunikaty As New List(Of String)
     Private Uzytkownik, Haslo As String
     Private ReadOnly Obsluzone As New HashSet(Of Form)
-    Friend WithEvents Zegar As New Timer With {.Interval = 100}
+    Private WithEvents Zegar As New Timer With {.Interval = 100}
 
     Public Function Uruchom(Optional Uzytkownik As String = "Szef", Optional Haslo As String = "szef1") As Form1
         Start.Uzytkownik = Uzytkownik
@@ -38,6 +38,37 @@ Public Module Start
         Zegar.Start()
         c.PerformClick()
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Runs akcja (a click) while odpowiedz answers the modal windows it opens (False: not ready yet, asked again
+    ''' on the next tick). The fixture's own answering (Esc) is paused meanwhile, or it would close them first. Mono runs
+    ''' no tick inside a tick: an answer whose click opens another window must post that click (BeginInvoke).
+    ''' </summary>
+    Public Sub KliknijIOdpowiedz(akcja As Action, odpowiedz As Func(Of Form, Boolean))
+        Dim obsluzone As New HashSet(Of Form)
+        Dim proby As Integer = 0
+        Dim odpowiadajacy As New Timer With {.Interval = 50}
+        AddHandler odpowiadajacy.Tick,
+            Sub()
+                For Each okno In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal AndAlso o.Visible AndAlso Not obsluzone.Contains(o)).ToList
+                    obsluzone.Add(okno)
+                    If Not odpowiedz(okno) Then
+                        obsluzone.Remove(okno)
+                        proby += 1
+                        If proby > 200 Then okno.Close()
+                    End If
+                Next
+            End Sub
+        Zegar.Stop()
+        odpowiadajacy.Start()
+        Try
+            akcja()
+            Application.DoEvents()
+        Finally
+            odpowiadajacy.Dispose()
+            Zegar.Start()
+        End Try
     End Sub
 
     Public Function Pole(o As Object, nazwa As String) As Object

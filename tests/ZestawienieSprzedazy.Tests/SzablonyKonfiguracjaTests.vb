@@ -9,38 +9,6 @@ Imports System.Threading
 ''' </summary>
 Public Class SzablonyKonfiguracjaTests
 
-    ''' <summary>
-    ''' Runs what a click on c runs while odpowiedz answers the modal windows it opens (False: not ready yet, asked again
-    ''' on the next tick). The fixture's own answering (Esc) is paused meanwhile, or it would close them first. Mono runs
-    ''' no tick inside a tick: an answer whose click opens another window must post that click (BeginInvoke).
-    ''' </summary>
-    Private Shared Sub KliknijIOdpowiedz(c As Object, odpowiedz As Func(Of Form, Boolean))
-        Dim zegarStartu = Start.Zegar
-        Dim obsluzone As New HashSet(Of Form)
-        Dim proby As Integer = 0
-        Dim zegar As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler zegar.Tick,
-            Sub()
-                For Each okno In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal AndAlso o.Visible AndAlso Not obsluzone.Contains(o)).ToList
-                    obsluzone.Add(okno)
-                    If Not odpowiedz(okno) Then
-                        obsluzone.Remove(okno)
-                        proby += 1
-                        If proby > 200 Then okno.Close()
-                    End If
-                Next
-            End Sub
-        zegarStartu.Stop()
-        zegar.Start()
-        Try
-            c.PerformClick()
-            Application.DoEvents()
-        Finally
-            zegar.Dispose()
-            zegarStartu.Start()
-        End Try
-    End Sub
-
     Private Shared Function Kontrolki(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(k) {k}.Concat(Kontrolki(k)))
     End Function
@@ -133,7 +101,7 @@ Public Class SzablonyKonfiguracjaTests
         Try
             UstawWybory(f)
             Dim przed = Stan(f)
-            KliknijIOdpowiedz(f.bt_zapisz, Function(okno)
+            KliknijIOdpowiedz(AddressOf f.bt_zapisz.PerformClick, Function(okno)
                                                Kontrolki(okno).OfType(Of TextBox).First.Text = nazwa ' the InputBox
                                                Return KliknijPrzycisk(okno, "OK")
                                            End Function)
@@ -142,10 +110,10 @@ Public Class SzablonyKonfiguracjaTests
 
             f = Uruchom()
             Assert.NotEqual(przed, Stan(f))
-            KliknijIOdpowiedz(f.bt_otworz, Function(okno) WybierzSzablon(okno, nazwa, "bt_open"))
+            KliknijIOdpowiedz(AddressOf f.bt_otworz.PerformClick, Function(okno) WybierzSzablon(okno, nazwa, "bt_open"))
             Assert.Equal(przed, Stan(f))
 
-            KliknijIOdpowiedz(f.bt_otworz, Function(okno) If(TypeOf okno Is fm_OtworzSzablonZestawienia,
+            KliknijIOdpowiedz(AddressOf f.bt_otworz.PerformClick, Function(okno) If(TypeOf okno Is fm_OtworzSzablonZestawienia,
                                                               WybierzSzablon(okno, nazwa, "bt_kasuj"),
                                                               KliknijPrzycisk(okno, "Tak"))) ' the question before deleting
             Assert.Equal(0, CInt(Wartosc("SELECT COUNT(*) AS w FROM dbo.ralsaza_konfiguracja WHERE konf_str1=@n", New SqlParameter("@n", nazwa))))
@@ -212,7 +180,7 @@ Public Class SzablonyKonfiguracjaTests
         Try
             Assert.False(f.ch_koloruj.Checked)
             Assert.False(Widoczne(Form1.KhPola, "NIP") OrElse Widoczne(Form1.TwPola, "Gwarancja (mies.)")) ' NIP: a fixed column; Gwarancja: a custom field
-            KliknijIOdpowiedz(f.KonfiguracjaToolStripMenuItem,
+            KliknijIOdpowiedz(AddressOf f.KonfiguracjaToolStripMenuItem.PerformClick,
                               Function(okno)
                                   Dim kh As CheckedListBox = Pole(okno, "chl_kh"), tw As CheckedListBox = Pole(okno, "chl_tw")
                                   If kh.Items.Count = 0 Then Return False ' its Shown has not filled it yet
