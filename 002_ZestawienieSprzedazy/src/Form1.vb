@@ -477,7 +477,7 @@ Partial Public Class Form1
         KhPola.Add(New PolaWlasne(10, "Symbol Kontrahenta", "adr_Symbol", 130, "A.adr_Symbol", True))
         KhPola.Add(New PolaWlasne(11, "Nazwa Kontrahenta", "adr_Nazwa", 230, "A.adr_Nazwa", True))
         ' Line feeds become spaces so a multi-line full name fits in one grid row.
-        KhPola.Add(New PolaWlasne(14, "Nazwa Pełna Kontrahenta", "adr_NazwaPelna", 230, "Replace (A.adr_NazwaPelna,char (10),' ')", True))
+        KhPola.Add(New PolaWlasne(17, "Nazwa Pełna Kontrahenta", "adr_NazwaPelna", 230, "Replace (A.adr_NazwaPelna,char (10),' ')", True))
         KhPola.Add(New PolaWlasne(12, "Adres (ulica,miasto)", "adr_Adres", 300, "RTRIM (A.adr_Adres+' '+A.adr_Miejscowosc)", True))
         KhPola.Add(New PolaWlasne(13, "NIP", "adr_Opis", 120, "ISNULL (A.adr_NIP,'')", True))
         KhPola.Add(New PolaWlasne(14, "Ulica", "adr_ulica", 120, "ISNULL (A.adr_adres,'')", True))
@@ -1555,11 +1555,11 @@ Partial Public Class Form1
                                 pola_wl = CTwPola
                             Case 5
                                 ' Document field 11 gets width 230 when KhPola field 11 is
-                                ' chosen or field 14 is not. Field 21 gets width 230 when
-                                ' field 14 is chosen. A negative TypPola hides the column (see
+                                ' chosen or field 17 is not. Field 21 gets width 230 when
+                                ' field 17 is chosen. A negative TypPola hides the column (see
                                 ' the width and visibility rules below).
-                                czy_rok_rok = (JestWybranePole(11, KhPola) OrElse Not JestWybranePole(14, KhPola))
-                                czyj_okres_sprz = JestWybranePole(14, KhPola)
+                                czy_rok_rok = (JestWybranePole(11, KhPola) OrElse Not JestWybranePole(17, KhPola))
+                                czyj_okres_sprz = JestWybranePole(17, KhPola)
                                 For Each pwl In DokPola
                                     If pwl.IDPola = 11 Then
                                         pwl.TypPola = 230 * If(czy_rok_rok, 1, -1)
@@ -1978,7 +1978,7 @@ Partial Public Class Form1
                                             If polwl.TypPola > 0 OrElse (polwl.IDPola >= 10 AndAlso polwl.IDPola < 20) Then
                                                 If polwl.IDPola = 11 Then
                                                     sqlSelect &= ", CAST ('(Jednorazowy Kontrahent)' as varchar) as adr_Nazwa"
-                                                ElseIf polwl.IDPola = 14 Then
+                                                ElseIf polwl.IDPola = 17 Then
                                                     sqlSelect &= ", CAST ('(Jednorazowy Kontrahent)' as varchar) as adr_NazwaPelna"
                                                 Else
                                                     sqlSelect &= ", CAST ('' as varchar) as " & polwl.PoleSQL
@@ -5134,6 +5134,7 @@ Partial Public Class Form1
             Case 1
                 ustaw_filtr()
                 dgv.Focus()
+                lk_Kontrahent.Visible = True
             Case 2
                 iKh.Zakoncz(False)
                 sb_nazwa.Visible = False

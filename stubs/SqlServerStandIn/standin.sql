@@ -445,7 +445,7 @@ INSERT INTO dbo.nz_FinanseSplata VALUES
 --   per product WIERTARKA 3100/15, SZLIFIERKA 1500/10, CEMENT25 2000/100, PALETA 200/5; per month Jan 3500/20,
 --   Mar 2200/105, Jun 1100/5. fnZestSub_KosztSpr of purchase positions is 0 (they issue nothing), so cost 0, profit 6800.
 --   Received by (dok_Odebral): Piotr Wiśniewski 5700, Jan Kowalski 1100. FZ 1 and 3 paid, FZ 2 unpaid (liabilities).
--- WAREHOUSE RECEIPTS (vwZstPrzWgKhnt, PZ 2, 4, 6, 7): net 6900, qty 180 (PZ 3/MAG/2024 of 2024-09-02: CEMENT25 50 x 22,
+-- WAREHOUSE RECEIPTS (vwZstPrzWgKhnt, PZ 2, 4, 6, 7): net 7900, qty 180 (PZ 3/MAG/2024 of 2024-09-02: CEMENT25 50 x 22,
 --   DOSTAWCA, no invoice); per contractor DOSTAWCA 3300/155, PRODUCENT 4600/25; cost (ob_WartMag, not packaging) 7700.
 -- WAREHOUSE ISSUES (vwZstWydWgKhnt, WZ 11, 14, 16, 19, 21, 24): net 6930, qty 124, cost (ob_WartMag) 4570, profit 2360;
 --   per payer ALFA 2130/7, BETA 2100/54, GAMMA 2700/63; receipts PA issue stock themselves and are not WZ.

@@ -185,7 +185,9 @@ Public Class SzablonyKonfiguracjaTests
                                   Dim kh As CheckedListBox = Pole(okno, "chl_kh"), tw As CheckedListBox = Pole(okno, "chl_tw")
                                   If kh.Items.Count = 0 Then Return False ' its Shown has not filled it yet
                                   Pole(okno, "ch_Kolorowanie").Checked = True
-                                  kh.SetItemChecked(kh.Items.IndexOf("NIP"), True)
+                                  For i = 0 To kh.Items.Count - 1 ' Symbol, Nazwa, NIP and Ulica only
+                                      kh.SetItemChecked(i, {"Symbol Kontrahenta", "Nazwa Kontrahenta", "NIP", "Ulica"}.Contains(kh.Items(i)))
+                                  Next
                                   tw.SetItemChecked(tw.Items.IndexOf("Gwarancja (mies.)"), True)
                                   Pole(okno, "cmbM_TwCecha").WybierzOpcjeNazwa("Transport")
                                   Pole(okno, "bt_zapisz").PerformClick()
@@ -196,7 +198,8 @@ Public Class SzablonyKonfiguracjaTests
 
             f = Uruchom()
             Assert.True(f.ch_koloruj.Checked)
-            Assert.True(Widoczne(Form1.KhPola, "NIP") AndAlso Widoczne(Form1.TwPola, "Gwarancja (mies.)"))
+            Assert.Equal({"Symbol Kontrahenta", "Nazwa Kontrahenta", "NIP", "Ulica"}, Form1.KhPola.Where(Function(p) p.TypPola > 0).Select(Function(p) p.NazwaPola))
+            Assert.True(Widoczne(Form1.TwPola, "Gwarancja (mies.)"))
             Assert.Equal(2, Form1.konf.VInt1) ' sl_CechaTw 2 = Transport
         Finally
             Dim w = przed.Rows(0)

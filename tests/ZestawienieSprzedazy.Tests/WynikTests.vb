@@ -91,6 +91,7 @@ Public Class WynikTests
         Assert.Equal(System.Drawing.Color.LightPink, alfa.Cells("netto2").Style.BackColor) ' colours kept: -50 after 950
         Kliknij(f.bt_left_filtr_cancel)
         Assert.False(f.tx_left_filtr.Visible)
+        Assert.True(f.lk_Kontrahent.Visible) ' the text filter hid it while open
         Assert.Equal(5, f.dgv.Rows.Count)
         f.Close()
     End Sub
