@@ -175,6 +175,7 @@ Public Class SzablonyKonfiguracjaTests
     Public Sub Konfiguracja_ZapisanaWOknie_ObowiazujeOdNastepnegoStartu()
         Dim f = Uruchom()
         Dim kolumny = "konf_int1, konf_bool1, konf_str6, konf_str7, konf_strL8, konf_strL9, konf_strL10"
+        Dim wybraneKh = {"Symbol Kontrahenta", "Nazwa Kontrahenta", "NIP", "Ulica"}
         Dim przed As New DataTable
         Assert.True(sql_Select(Form1.Myconn.SqlConn, True, przed, "SELECT " & kolumny & " FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=13 AND konf_konfId=0", Nothing, Nothing, 30, Nothing))
         Try
@@ -185,8 +186,8 @@ Public Class SzablonyKonfiguracjaTests
                                   Dim kh As CheckedListBox = Pole(okno, "chl_kh"), tw As CheckedListBox = Pole(okno, "chl_tw")
                                   If kh.Items.Count = 0 Then Return False ' its Shown has not filled it yet
                                   Pole(okno, "ch_Kolorowanie").Checked = True
-                                  For i = 0 To kh.Items.Count - 1 ' Symbol, Nazwa, NIP and Ulica only
-                                      kh.SetItemChecked(i, {"Symbol Kontrahenta", "Nazwa Kontrahenta", "NIP", "Ulica"}.Contains(kh.Items(i)))
+                                  For i = 0 To kh.Items.Count - 1
+                                      kh.SetItemChecked(i, wybraneKh.Contains(kh.Items(i)))
                                   Next
                                   tw.SetItemChecked(tw.Items.IndexOf("Gwarancja (mies.)"), True)
                                   Pole(okno, "cmbM_TwCecha").WybierzOpcjeNazwa("Transport")
@@ -198,7 +199,7 @@ Public Class SzablonyKonfiguracjaTests
 
             f = Uruchom()
             Assert.True(f.ch_koloruj.Checked)
-            Assert.Equal({"Symbol Kontrahenta", "Nazwa Kontrahenta", "NIP", "Ulica"}, Form1.KhPola.Where(Function(p) p.TypPola > 0).Select(Function(p) p.NazwaPola))
+            Assert.Equal(wybraneKh, Form1.KhPola.Where(Function(p) p.TypPola > 0).Select(Function(p) p.NazwaPola))
             Assert.True(Widoczne(Form1.TwPola, "Gwarancja (mies.)"))
             Assert.Equal(2, Form1.konf.VInt1) ' sl_CechaTw 2 = Transport
         Finally
