@@ -20,7 +20,7 @@ Public Class UpdateProgramVersion
     ''' <summary>
     ''' Link do programu 7z.exe
     ''' </summary>
-    Public Property ProgramUrlUpdate7z As String = "http://www.vendor.example/dane/AktualneWersje/7z.exe"
+    Public Property ProgramUrlUpdate7z As String = "https://www.vendor.example/dane/AktualneWersje/7z.exe"
     Public Property ProgramUrlWWW As String = "http://www.vendor.example"
     Private Class cFileDownloaded
         Public URL As String = ""
@@ -324,6 +324,7 @@ Public Class UpdateProgramVersion
             wc.Dispose()
             downinfo.Status = True
         Catch ex As Exception
+            If wc IsNot Nothing Then wc.Dispose()
             downinfo.Status = False
         End Try
         Return downinfo
@@ -357,7 +358,8 @@ Public Class UpdateProgramVersion
                     Application.DoEvents()
                 End If
                 If RetVal Then
-                    If String.IsNullOrEmpty(ProgramUrlMD5) OrElse (ProgramUrlMD5.Length = 32 AndAlso
+                    ' The downloaded file is run only when the version file gives its MD5 and it matches.
+                    If (ProgramUrlMD5.Length = 32 AndAlso
                                                 DownloadedFileToUpdate(0).FileMD5.ToUpper.Trim.Length = 32 AndAlso
                                                 StrComp(DownloadedFileToUpdate(0).FileMD5.ToUpper.Trim, ProgramUrlMD5.ToUpper.Trim) = 0) Then
                         'jeżeli pobrany plik jest archiwum, trzeba pobrać jeszcze program 7z.exe
@@ -410,7 +412,11 @@ Public Class UpdateProgramVersion
                     If Not String.IsNullOrEmpty(s) Then
                         For Each p As Process In Process.GetProcesses
                             If p.ProcessName = s Then
-                                p.Kill()
+                                ' A process that has already ended or cannot be stopped does not stop the update.
+                                Try
+                                    p.Kill()
+                                Catch ex As Exception
+                                End Try
                             End If
                         Next
                     End If
