@@ -10,8 +10,8 @@ Imports ADODB
 Public Class Konfiguracja_RALSAZA
 
     ''' <summary>
-    ''' Stays False when the constructor could neither upgrade nor create the table. WriteConfig
-    ''' then returns False before touching the database.
+    ''' Stays False when the constructor could neither upgrade nor create the table, or could not
+    ''' read it. WriteConfig then returns False before touching the database.
     ''' </summary>
     Private ReadOnly Pinitialized As Boolean = False
 
@@ -784,7 +784,8 @@ Public Class Konfiguracja_RALSAZA
                     rslt = sql_Exec(pMyConn, True, pAddColumns, Nothing, transSQLSysTab, Nothing, 1500)
 
                 Case 2
-                    ' A count of 0 skips the rebuild and still reports success.
+                    ' A count of 0 skips the copy: the empty table is created anew with the
+                    ' current schema.
                     Dim ILDanych As Integer = 0
 
                     DODATKOWY_SELECT = "SELECT COUNT (*) as il FROM dbo.ralsaza_konfiguracja"
@@ -841,6 +842,8 @@ Public Class Konfiguracja_RALSAZA
                                 rslt = False
                             End If
                         End If
+                    ElseIf rslt Then
+                        rslt = init_KonfigTable(pMyConn, transSQLSysTab)
                     End If
 
             End Select
@@ -885,9 +888,15 @@ Public Class Konfiguracja_RALSAZA
 
         Dim iphDane As New DataTable
         Dim pMyDt As New DataTable
+        ' Stays 1 when the check itself fails, so the table is then never created anew.
+        Dim ILTabel As Integer = 1
+
+        'sprawdzenie czy jest tabela konfiguracji; bez niej nie ma czego aktualizować, tylko ją utworzyć
+        sql_Select_Value(pMyConn, True, ILTabel, "SELECT COUNT (*) as il FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_SCHEMA=@schemat AND TABLE_NAME=@tabela", "il", "", sqlTrans, 1500,
+                         {New SqlParameter("@schemat", "dbo"), New SqlParameter("@tabela", "ralsaza_konfiguracja")})
 
         'Sprawdzenie wymaganych pól daty
-        If Not sql_Select(pMyConn, True, pMyDt, "SELECT TOP 1 konf_date1, konf_date5 FROM dbo.ralsaza_konfiguracja", Nothing, sqlTrans, 1500, Nothing) Then
+        If ILTabel > 0 AndAlso Not sql_Select(pMyConn, True, pMyDt, "SELECT TOP 1 konf_date1, konf_date5 FROM dbo.ralsaza_konfiguracja", Nothing, sqlTrans, 1500, Nothing) Then
             ' The date columns are checked first. A failing probe query is taken to mean missing
             ' columns.
             If Not UpgradeTableData(pMyConn, 1, sqlTrans) Then
@@ -898,7 +907,7 @@ Public Class Konfiguracja_RALSAZA
 
 
         'sprawdzenie czy wszystkie pola są dodane do bazy
-        If Not sql_Select(pMyConn, True, pMyDt, "SELECT TOP 1 konf_strSL11, konf_strSL12 FROM dbo.ralsaza_konfiguracja", Nothing, sqlTrans, 1500, Nothing) Then
+        If ILTabel > 0 AndAlso Not sql_Select(pMyConn, True, pMyDt, "SELECT TOP 1 konf_strSL11, konf_strSL12 FROM dbo.ralsaza_konfiguracja", Nothing, sqlTrans, 1500, Nothing) Then
             ' Missing SL columns start the full rebuild, which keeps the existing rows.
             If Not UpgradeTableData(pMyConn, 2, sqlTrans) Then
                 Pinitialized = False
@@ -908,7 +917,7 @@ Public Class Konfiguracja_RALSAZA
 
 
         'wczytanie danych konfiguracji
-        If sql_Select(pMyConn, True, iphDane, "SELECT *, konf_bool9 as tmp1 FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=" + IdProgram.ToString + " AND konf_konfId=" + IdParam.ToString, Nothing, sqlTrans, 1500, Nothing) Then
+        If ILTabel > 0 AndAlso sql_Select(pMyConn, True, iphDane, "SELECT *, konf_bool9 as tmp1 FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=" + IdProgram.ToString + " AND konf_konfId=" + IdParam.ToString, Nothing, sqlTrans, 1500, Nothing) Then
             'sprawdzenie czy cos jest wczytane, jeśli nie 
 
             If iphDane.Rows.Count < 1 Then
@@ -934,7 +943,9 @@ Public Class Konfiguracja_RALSAZA
 
             End If
 
-        Else
+        ElseIf ILTabel = 0 Then
+            ' Only a missing table is created here. A failed read of an existing table leaves
+            ' the instance uninitialized and the stored rows untouched.
             'aktualizacja tabeli konfiguracji
             If Not init_KonfigTable(pMyConn, sqlTrans) Then
                 ' Failed creation leaves the instance uninitialized, so WriteConfig returns False.
