@@ -192,7 +192,7 @@ Partial Class fm_wybor_opcji
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.MinimumSize = New System.Drawing.Size(324, 170)
-        Me.Name = "Form2"
+        Me.Name = "fm_wybor_opcji"
         Me.KeyPreview = True
         Me.ShowIcon = False
         Me.ShowInTaskbar = False

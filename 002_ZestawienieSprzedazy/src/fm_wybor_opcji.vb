@@ -166,12 +166,13 @@ Public Class fm_wybor_opcji
 #Region "OK / Anuluj"
     Private Sub bt_ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bt_OK.Click
         '----------------
+        ' Rows hidden by the filter keep their ticks in PolaTMP, so the choice is taken from every row.
         ReDim ArPolaWybrane(-1)
-        For lp As Integer = 0 To DTDane.Rows.Count - 1
-            If chl_opcje.GetItemChecked(lp) = True Then
+        For lp As Integer = 0 To DTDaneOrg.Rows.Count - 1
+            If PolaTMP.Contains(CInt(DTDaneOrg.Rows(lp).Item(IDPole))) Then
                 Dim size As Integer = ArPolaWybrane.Length
                 ReDim Preserve ArPolaWybrane(size)
-                ArPolaWybrane(size) = DTDane.Rows(lp).Item(IDPole)
+                ArPolaWybrane(size) = DTDaneOrg.Rows(lp).Item(IDPole)
             End If
         Next
 
@@ -182,13 +183,14 @@ Public Class fm_wybor_opcji
     End Sub
 
     ''' <summary>
-    ''' The label follows the order of ArPolaWybrane and uses names from DTDane. IDs {3,7} with
+    ''' The label follows the order of ArPolaWybrane and uses names from all rows (DTDaneOrg), also
+    ''' those the filter hides. IDs {3,7} with
     ''' names "A","B" give "A, B". With nothing chosen, it gives "Wybierz".
     ''' </summary>
     Private Function ZrobString() As String
         Dim PC As String = ""
         For a As Integer = 0 To ArPolaWybrane.Length - 1
-            For Each DRA As DataRow In DTDane.Rows
+            For Each DRA As DataRow In DTDaneOrg.Rows
                 If DRA.Item(IDPole) = ArPolaWybrane(a) Then
                     PC += IIf(PC.Length > 0, ", ", "") + DRA.Item(NazwaPole)
                 End If
@@ -201,10 +203,12 @@ Public Class fm_wybor_opcji
     ''' <summary>
     ''' A row whose ID is -1 is the "none" entry. Ticking it clears all other ticks, and ticking any
     ''' other row clears it. ItemCheck fires before the state changes, and the nested SetItemChecked
-    ''' calls only untick, so they don't cascade further.
+    ''' calls only untick, so they don't cascade further. PolaTMP follows every change, and the rule
+    ''' also clears the ticks of rows the filter hides.
     ''' </summary>
     Private Sub chl_opcje_ItemCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles chl_opcje.ItemCheck
         If InitOK = True Then
+            Dim ID As Integer = DTDane.Rows(e.Index).Item(IDPole)
             If DTDane.Rows(e.Index).Item(IDPole) = -1 Then
                 If e.NewValue = CheckState.Checked Then
                     For x As Integer = 0 To DTDane.Rows.Count - 1
@@ -212,6 +216,7 @@ Public Class fm_wybor_opcji
                             chl_opcje.SetItemChecked(x, False)
                         End If
                     Next
+                    ReDim PolaTMP(-1)
                 End If
             Else
                 If e.NewValue = CheckState.Checked Then
@@ -220,8 +225,11 @@ Public Class fm_wybor_opcji
                             chl_opcje.SetItemChecked(x, False)
                         End If
                     Next
+                    PolaTMP = PolaTMP.Where(Function(a) a <> -1).ToArray
                 End If
             End If
+            PolaTMP = PolaTMP.Where(Function(a) a <> ID).ToArray
+            If e.NewValue = CheckState.Checked Then PolaTMP = PolaTMP.Concat({ID}).ToArray
 
         End If
 
@@ -259,7 +267,7 @@ Public Class fm_wybor_opcji
             chl_opcje.Items.Add(DTDane.Rows(lp).Item(NazwaPole).ToString.Trim)
             '----------------------------------------------------------------
             ID = DTDane.Rows(lp).Item(IDPole)
-            For Each a As Integer In ArPolaWybrane
+            For Each a As Integer In PolaTMP
                 If a = ID Then
                     chl_opcje.SetItemChecked(lp, True)
                 End If
@@ -326,6 +334,8 @@ Public Class fm_wybor_opcji
         IDPole = DT_NazwaPolaID
         NazwaPole = DT_NazwaPolaName
         ArPolaWybrane = AR_TabelaZaznaczonychID
+        ' PolaTMP holds the current ticks of all rows; ArPolaWybrane stays the incoming choice until OK.
+        PolaTMP = AR_TabelaZaznaczonychID
 
         ZrobOpcjeZDanych()
 

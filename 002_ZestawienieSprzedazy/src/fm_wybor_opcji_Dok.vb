@@ -52,8 +52,8 @@ Public Class fm_wybor_opcji_Dok
     End Sub
 
     ''' <summary>
-    ''' Rebuilding the list clears the checks and restores only ArPolaWybrane, so the IDs checked on
-    ''' the rows now visible are saved first and checked again afterwards.
+    ''' Rebuilding the list clears the checks and restores those kept in PolaTMP; the IDs checked on
+    ''' the rows now visible are also saved first and checked again afterwards.
     ''' </summary>
     Private Sub bt_F8_OK_Click(sender As Object, e As EventArgs) Handles bt_F8_OK.Click
         Dim Lzaznczenie As New List(Of Integer)
@@ -207,13 +207,14 @@ Public Class fm_wybor_opcji_Dok
 
     Private Sub bt_ok_Click(sender As Object, e As EventArgs) Handles bt_OK.Click
 
-        ' Starts from an empty array. With nothing checked, ZrobString returns "Wybierz".
+        ' Starts from an empty array. With nothing checked, ZrobString returns "Wybierz". Rows hidden
+        ' by the filter keep their checks in PolaTMP, so every row is looked at.
         ReDim ArPolaWybrane(-1)
-        For y = 0 To DTDane.Rows.Count - 1
-            If chl_opcje.GetItemChecked(y) Then
+        For y = 0 To DTDaneOrg.Rows.Count - 1
+            If PolaTMP.Contains(CInt(DTDaneOrg.Rows(y)(IDPole))) Then
                 Dim Ile = ArPolaWybrane.Length
                 ReDim Preserve ArPolaWybrane(Ile)
-                ArPolaWybrane(Ile) = CInt(DTDane.Rows(y)(IDPole))
+                ArPolaWybrane(Ile) = CInt(DTDaneOrg.Rows(y)(IDPole))
             End If
         Next
         StrPolaWybrane = ZrobString()
@@ -223,13 +224,14 @@ Public Class fm_wybor_opcji_Dok
     End Sub
 
     ''' <summary>
-    ''' Names follow the order of ArPolaWybrane. An ID with no row in DTDane is skipped.
+    ''' Names follow the order of ArPolaWybrane, from all rows (DTDaneOrg), also those the filter
+    ''' hides. An ID with no row is skipped.
     ''' </summary>
     Private Function ZrobString() As String
         Dim Tmp As String = ""
 
         For y = 0 To ArPolaWybrane.Length - 1
-            For Each dr As DataRow In DTDane.Rows
+            For Each dr As DataRow In DTDaneOrg.Rows
                 If dr(IDPole) = ArPolaWybrane(y) Then Tmp += IIf(Tmp.Length > 0, ", ", "") + dr(NazwaPole)
             Next
 
@@ -241,15 +243,18 @@ Public Class fm_wybor_opcji_Dok
 
     ''' <summary>
     ''' ItemCheck fires before the change, so e.NewValue is the coming state. Checking -1 unchecks
-    ''' all other rows, and checking any other row unchecks -1.
+    ''' all other rows, and checking any other row unchecks -1. PolaTMP follows every change, and the
+    ''' rule also clears the checks of rows the filter hides.
     ''' </summary>
     Private Sub chl_opcje_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles chl_opcje.ItemCheck
         If InitOK Then
+            Dim Wart As Integer = DTDane.Rows(e.Index)(IDPole)
             If DTDane.Rows(e.Index)(IDPole) = -1 Then
                 If e.NewValue = CheckState.Checked Then
                     For x = 0 To DTDane.Rows.Count - 1
                         If DTDane.Rows(x)(IDPole) <> -1 Then chl_opcje.SetItemChecked(x, False)
                     Next
+                    ReDim PolaTMP(-1)
                 End If
             Else
                 If e.NewValue = CheckState.Checked Then
@@ -258,8 +263,11 @@ Public Class fm_wybor_opcji_Dok
                             chl_opcje.SetItemChecked(x, False)
                         End If
                     Next
+                    PolaTMP = PolaTMP.Where(Function(itm) itm <> -1).ToArray
                 End If
             End If
+            PolaTMP = PolaTMP.Where(Function(itm) itm <> Wart).ToArray
+            If e.NewValue = CheckState.Checked Then PolaTMP = PolaTMP.Concat({Wart}).ToArray
         End If
     End Sub
 
@@ -284,7 +292,7 @@ Public Class fm_wybor_opcji_Dok
         For x = 0 To DTDane.Rows.Count - 1
             chl_opcje.Items.Add(DTDane.Rows(x)(NazwaPole).ToString.Trim)
             Dim Wart As Integer = DTDane.Rows(x)(IDPole)
-            For Each itm In ArPolaWybrane
+            For Each itm In PolaTMP
                 If itm = Wart Then chl_opcje.SetItemChecked(x, True)
             Next
         Next
@@ -344,6 +352,8 @@ Public Class fm_wybor_opcji_Dok
         IDPole = DT_NazwaPolaID
         NazwaPole = DT_NazwaPolaName
         ArPolaWybrane = AR_TabelaZaznaczonychID
+        ' PolaTMP holds the current checks of all rows; ArPolaWybrane stays the incoming choice until OK.
+        PolaTMP = AR_TabelaZaznaczonychID
 
         ZrobOpcjeZDanych()
 
