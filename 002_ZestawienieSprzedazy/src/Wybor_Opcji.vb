@@ -769,8 +769,8 @@ Public Class Wybor_Opcji
         ArTmpId = IDSplitString.Split(Chr(253))
         For i As Integer = 0 To ArTmpId.Length - 1
             If Int32.TryParse(ArTmpId(i), TmpId) Then
-                Array.Resize(ArZwrot, i + 1)
-                ArZwrot(i) = TmpId
+                Array.Resize(ArZwrot, ArZwrot.Length + 1)
+                ArZwrot(ArZwrot.Length - 1) = TmpId
             End If
         Next
 

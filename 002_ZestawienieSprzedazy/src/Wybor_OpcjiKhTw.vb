@@ -271,7 +271,7 @@ Public Class Wybor_OpcjiKhTw
                 " FROM dbo.kh__Kontrahent K INNER JOIN dbo.adr__Ewid A ON (A.adr_TypAdresu=1 AND A.adr_IdObiektu=K.kh_id)" &
                 " WHERE kh_jednorazowy=0" & If(String.IsNullOrEmpty(SqlWhereOptional.Trim), "", " AND " & SqlWhereOptional)
         Else
-            StrOrder = "SELECT TOP 100000000 tw_id, tw_nazwa+' ('+tw_symbol+')' as tw_nazwasymbol, tw_nazwa, tw_symbol tw_Opis" &
+            StrOrder = "SELECT TOP 100000000 tw_id, tw_nazwa+' ('+tw_symbol+')' as tw_nazwasymbol, tw_nazwa, tw_symbol, tw_Opis" &
                 " FROM dbo.tw__Towar" &
                 " WHERE 1=1" & If(String.IsNullOrEmpty(SqlWhereOptional.Trim), "", " AND " & SqlWhereOptional)
         End If
@@ -641,8 +641,8 @@ Public Class Wybor_OpcjiKhTw
 
         For XH As Integer = 0 To Arrtemp.Length - 1
             If Integer.TryParse(Arrtemp(XH), itmp) Then
-                ReDim Preserve Arr(XH)
-                Arr(XH) = itmp
+                ReDim Preserve Arr(Arr.Length)
+                Arr(Arr.Length - 1) = itmp
             End If
         Next
 

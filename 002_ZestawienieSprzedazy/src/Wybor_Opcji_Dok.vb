@@ -730,8 +730,8 @@ Public Class Wybor_Opcji_Dok
 
         For i As Integer = 0 To ar.Length - 1
             If Integer.TryParse(ar(i), TmpId) = True Then
-                Array.Resize(id, i + 1)
-                id(i) = TmpId
+                Array.Resize(id, id.Length + 1)
+                id(id.Length - 1) = TmpId
             End If
         Next
 
