@@ -74,7 +74,9 @@ Public Class GT_COM
 
             ' An unknown identifier ends here. Otherwise the fields come from the first
             ' returned row.
-            If rs.RecordCount = 0 Then
+            ' A forward-only cursor gives RecordCount -1, so EOF tells an empty result.
+            If rs.RecordCount = 0 OrElse rs.EOF Then
+                rs.Close()
                 Wspolne_RALSAZA.blad("Brak podanego użytkownika w bazie danych", Nothing, Nothing, Nothing)
                 Return LStruct
             End If
@@ -83,6 +85,7 @@ Public Class GT_COM
             LStruct.GTUserHaslo = rs.Fields("uz_Haslo").Value
             LStruct.GTUserId = rs.Fields("uz_id").Value
             LStruct.GTUserNazwiskoImie = rs.Fields("uz_Nazwisko").Value + " " + rs.Fields("uz_imie").Value
+            rs.Close()
 
             ' Values are cut from the host connection string. "Source=" also matches "Data
             ' Source=", and a missing key gives "".

@@ -290,10 +290,6 @@ Public Class ComboMenuBox
 		End Try
 
 		If LOK = True Then LOK = Dodaj(ListMenu, WybierzPozycje)
-		' WybierzPozycje 0 or -1 cannot match any list item when that special option is on,
-		' because such Ids were skipped, so the special option is selected here instead.
-		If LOK = True AndAlso WybierzPozycje = 0 AndAlso LCzyJestOpcjaBrak = True Then WybierzBrak()
-		If LOK = True AndAlso WybierzPozycje = -1 AndAlso LCzyJestOpcjaDowolny = True Then WybierzDowolny()
 		Return LOK
 	End Function
 
@@ -364,6 +360,8 @@ Public Class ComboMenuBox
 		Dim LOK As Boolean = True
 		Dim MnuPoz As New List(Of ToolStripMenuItem)
 
+		If LInited = False Then Return False
+
 		' Ids reserved for the special options (0 with BRAK, -1 with DOWOLNY), Ids already added,
 		' and Ids at or below -1999999999 are skipped without an error. Only the remaining items
 		' are added.
@@ -402,6 +400,10 @@ Public Class ComboMenuBox
 			AddHandler LPoz1.MnuPoz.Click, AddressOf MnuPoz_Click
 			If LPoz1.Id = WybierzPozycje Then MnuPoz_Click(LPoz1.MnuPoz, Nothing)
 		Next
+		' WybierzPozycje 0 or -1 cannot match any list item when that special option is on,
+		' because such Ids were skipped, so the special option is selected here instead.
+		If LOK = True AndAlso WybierzPozycje = 0 AndAlso LCzyJestOpcjaBrak = True Then WybierzBrak()
+		If LOK = True AndAlso WybierzPozycje = -1 AndAlso LCzyJestOpcjaDowolny = True Then WybierzDowolny()
 
 		Return LOK
 	End Function
@@ -492,6 +494,10 @@ Public Class ComboMenuBox
 		LWybranyId = -2
 		LWybranaNazwa = ""
 		LCzekaNaWybor = True
+		LOpcjaDowolny = False
+		LOpcjaBrak = False
+		If LMnu IsNot Nothing AndAlso LMnu.Tag IsNot Nothing Then CType(LMnu.Tag, ToolStripMenuItem).Checked = False
+		If LMnu IsNot Nothing Then LMnu.Tag = Nothing
 	End Sub
 
 	Private Sub DodajOpcjaDowolny()
@@ -534,6 +540,13 @@ Public Class ComboMenuBox
 		' The link's font size is stored once and applied to every menu item created later,
 		' including DOWOLNY and BRAK.
 		If CzcionkaLinku = True Then LCzcionkaLinku = LinkLabelWinForm.Font.Size
+
+		' A repeated Init starts over: the old menu with its items goes, and so do the old Ids and options.
+		If LMnu IsNot Nothing Then LMnu.Dispose()
+		LPoz.Clear()
+		LDodane.Clear()
+		LCzyJestOpcjaDowolny = False
+		LCzyJestOpcjaBrak = False
 
 		'ContextMenuStrip1
 		LMnu = New System.Windows.Forms.ContextMenuStrip()

@@ -136,7 +136,7 @@ Public Class GT_KhInstynkt
     Public Sub InitSfera(ByVal oNav As InsERT.Navireo)
         If oNav IsNot Nothing Then
 
-            LoSGT = oNav
+            LoNav = oNav
             UzywajSfery = True
             LSferaInited = True
         End If
@@ -438,6 +438,7 @@ Public Class GT_KhInstynkt
             End If
             ZajetaSfera = False
         Catch ex As Exception
+            ZajetaSfera = False
             Wspolne_RALSAZA.blad("Bład wyboru kontrahenta", Nothing, Nothing, Nothing)
             odpowiedz = ""
         End Try
@@ -522,9 +523,10 @@ Public Class GT_KhInstynkt
         If LSferaInited Then
 
 
-            ' Every option, including the list and adding, runs only when the current LkhSymbol
-            ' exists in Sfera. Otherwise no window opens and an empty string is returned.
-            If KhManager().Istnieje(LkhSymbol) Then
+            ' The list (3) and adding (4) need no chosen customer. The other options run only when
+            ' the current LkhSymbol exists in Sfera; otherwise no window opens and an empty string
+            ' is returned.
+            If WyborOpcji >= 3 OrElse KhManager().Istnieje(LkhSymbol) Then
 
 
                 'Kontrahent tylko do oblsugi wyboru lub Faktur
@@ -584,7 +586,7 @@ Public Class GT_KhInstynkt
                         If Not String.IsNullOrEmpty(NazwaPNowegoKontrahenta) Then
                             LoKh.NazwaPelna.Podstawowy = Left(NazwaPNowegoKontrahenta, 255)
                         ElseIf Not String.IsNullOrEmpty(NazwaNowegoKontrahenta) Then
-                            LoKh.NazwaPelna = Left(NazwaNowegoKontrahenta, 255)
+                            LoKh.NazwaPelna.Podstawowy = Left(NazwaNowegoKontrahenta, 255)
                         End If
                         If Not String.IsNullOrEmpty(AdresNowegoKontrahenta) Then _
                             LoKh.Ulica = Left(AdresNowegoKontrahenta, 60)
@@ -699,6 +701,7 @@ Public Class GT_KhInstynkt
                 Application.DoEvents()
             End If
         Catch ex As Exception
+            ZajetaSfera = False
             Wspolne_RALSAZA.blad("Bład wywołania informatora kontrahenta", Nothing, Nothing, Nothing)
         End Try
     End Sub
@@ -725,6 +728,7 @@ Public Class GT_KhInstynkt
                 Application.DoEvents()
             End If
         Catch ex As Exception
+            ZajetaSfera = False
             Wspolne_RALSAZA.blad("Bład edycji kontrahenta", Nothing, Nothing, Nothing)
             odpowiedz = ""
         End Try
@@ -775,6 +779,7 @@ Public Class GT_KhInstynkt
                 Application.DoEvents()
             End If
         Catch ex As Exception
+            ZajetaSfera = False
             Wspolne_RALSAZA.blad("Bład wywołania informatora kontrahenta", Nothing, Nothing, Nothing)
         End Try
     End Sub
@@ -795,6 +800,7 @@ Public Class GT_KhInstynkt
             End If
             ZajetaSfera = False
         Catch ex As Exception
+            ZajetaSfera = False
             Wspolne_RALSAZA.blad("Bład edycji kontrahenta", Nothing, Nothing, Nothing)
             odpowiedz = ""
         End Try

@@ -661,7 +661,7 @@ Public Class GT_KhList
         ' the search. Any other key clears it. Shift alone keeps the text, and e.Handled stops the
         ' grid acting on a handled key.
         If (e.KeyCode >= Keys.A And e.KeyCode <= Keys.Z) Or (e.KeyCode >= Keys.D0 And e.KeyCode <= Keys.D9) Or e.KeyCode = Keys.Space Or e.KeyCode = Keys.Back Or (e.KeyCode >= 186 And e.KeyCode <= 192) _
-           Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Alt Or (e.KeyCode >= 219 AndAlso e.KeyCode <= 222) Then
+           Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Menu Or (e.KeyCode >= 219 AndAlso e.KeyCode <= 222) Then
             ' Jak naciśnięto dowolny znak to traktuje jako szukanie
             Select Case e.KeyCode
                 Case Keys.Back
@@ -735,7 +735,7 @@ Public Class GT_KhList
                     End If
                     '
                 Case Keys.ShiftKey
-                Case Keys.Alt
+                Case Keys.Menu
                 Case Else
                     ' The character depends on the current keyboard state, so Shift+1 appends "!".
                     ' Keys that ToAscii cannot turn into one character append vbNullChar.

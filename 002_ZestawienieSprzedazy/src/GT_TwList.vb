@@ -15,7 +15,7 @@ Public Class GT_TwList
     ''' <param name="OpisWidoczny">Czy widoczna kolumna z opisem</param>
     ''' <param name="TypRodzajWidoczny">Czy wswitlany rodzaj towary ikonami</param>
     ''' <param name="GrupaWidoczna">Czy widoczna flaga towaru</param>
-    ''' <param name="SQLWhereOptional">Dodanie warunków where podawanych w postaci: " AND Nazwa=4"</param>
+    ''' <param name="SQLWhereOptional">Dodanie warunków where podawanych w postaci: "Nazwa=4" (AND dodawane jest przed nimi)</param>
     ''' <param name="ZaznaczWybraneTowar">Jeżeli podawane, to wartości już wybrane towary</param>
     ''' <param name="NazwaProgramu">Nazwa programu w Registry</param>
     ''' <param name="NazwaOknaWyboruTowaru">Nazwa okna wyboru towaru</param>
@@ -298,7 +298,7 @@ Public Class GT_TwList
         ' Obsługa klawiszy, aby zwiększać SzukajTekst i rozpoznawać znaczki dziwne
         If e.KeyCode >= Keys.A And e.KeyCode <= Keys.Z OrElse e.KeyCode >= Keys.D0 And e.KeyCode <= Keys.D9 OrElse e.KeyCode = Keys.Space OrElse
             e.KeyCode = Keys.Back OrElse e.KeyCode >= Keys.OemSemicolon And e.KeyCode <= Keys.Oemtilde OrElse
-            e.KeyCode = Keys.ShiftKey OrElse e.KeyCode = Keys.Alt OrElse e.KeyCode >= Keys.OemOpenBrackets AndAlso e.KeyCode <= Keys.Oemquotes Then
+            e.KeyCode = Keys.ShiftKey OrElse e.KeyCode = Keys.Menu OrElse e.KeyCode >= Keys.OemOpenBrackets AndAlso e.KeyCode <= Keys.Oemquotes Then
 
             Select Case e.KeyCode
                 Case Keys.Back
@@ -359,7 +359,7 @@ Public Class GT_TwList
                     End If
                 Case Keys.ShiftKey
                     ' nic nie rób
-                Case Keys.Alt
+                Case Keys.Menu
                     ' nic nie rób
                 Case Else
                     ' Other accepted keys are translated through the current keyboard layout and

@@ -89,6 +89,8 @@ Public Class GT_WyborDatyZst
 
         LToolTip = TTToolTip
 
+        ' A repeated Init first undoes the earlier one: its menu goes and the first caption returns.
+        If LInited Then Zakoncz()
         LMnu = New ContextMenuStrip
 
         Llnk = LinkLabelWinForm

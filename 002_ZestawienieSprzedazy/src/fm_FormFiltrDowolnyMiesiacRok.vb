@@ -66,8 +66,8 @@ Partial Public Class fm_FormFiltrDowolnyMiesiacRok
 
     Private Sub bt_OK_Click(sender As System.Object, e As System.EventArgs) Handles bt_OK.Click
 
-        If (Me.LCzyMiesiac AndAlso (Me.cmb_mc.SelectedIndex >= 0 AndAlso Me.num_rok.Value >= 1970 AndAlso Me.num_rok.Value < 2099)) _
-            OrElse (Me.LCzyMiesiac = False AndAlso (Me.num_rok.Value >= 1970 AndAlso Me.num_rok.Value < 2099)) Then
+        If (Me.LCzyMiesiac AndAlso (Me.cmb_mc.SelectedIndex >= 0 AndAlso Me.num_rok.Value >= 1970 AndAlso Me.num_rok.Value <= 2099)) _
+            OrElse (Me.LCzyMiesiac = False AndAlso (Me.num_rok.Value >= 1970 AndAlso Me.num_rok.Value <= 2099)) Then
 
             Me.CzyOK = True
 

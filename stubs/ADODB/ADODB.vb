@@ -70,6 +70,17 @@ Public Class Recordset
         End Get
     End Property
 
+    ''' <summary>True when there is no current row: here, when the result is empty.</summary>
+    Public ReadOnly Property EOF As Boolean
+        Get
+            Return LDT.Rows.Count = 0
+        End Get
+    End Property
+
+    Public Sub Close()
+        LDT.Clear()
+    End Sub
+
     Public ReadOnly Property Fields As Fields
         Get
             Return New Fields With {.Wiersz = LDT.Rows(0)}
