@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The pick lists of contractors (GT_KhList) and products (GT_TwList), opened by the link of a Wybor_OpcjiKhTw: the
 ''' main window's chosen companies (lk_Kontrahent, OpcFirma) filter Wylicz by the contractors ticked in the list
-''' (figures: end of stubs/SqlServerStandIn/standin.sql).
+''' (figures: end of stubs/SqlServerStandIn/standin.sql); the option dialogs of the other filter links.
 ''' </summary>
 Public Class ListyTests
 
@@ -65,14 +65,15 @@ Public Class ListyTests
         f.Close()
     End Sub
 
-    ''' <summary>The main window has no product link: a Wybor_OpcjiKhTw for products is put on a link of its own.</summary>
+    ''' <summary>The main window has no product link: a Wybor_OpcjiKhTw for products is put on a link of its own, showing the
+    ''' chosen products by symbol.</summary>
     <Fact>
     Public Sub Towary_WybraneZListy()
         Dim f = Uruchom()
         Dim lk As New LinkLabel With {.Text = "Towar"}
         f.Controls.Add(lk)
         Dim towary As New Wybor_OpcjiKhTw
-        Assert.True(towary.Init(lk, f, "Wybierz towar", Form1.Myconn.SqlConn, Wybor_OpcjiKhTw.enumRodzajListy.Towary))
+        Assert.True(towary.Init(lk, f, "Wybierz towar", Form1.Myconn.SqlConn, Wybor_OpcjiKhTw.enumRodzajListy.Towary, PoleNazwyDoLinka:="tw_symbol"))
         KliknijLink(lk,
                     Sub(lista)
                         Wywolaj(lista, "OnKeyDown", New KeyEventArgs(Keys.F8))
@@ -81,6 +82,48 @@ Public Class ListyTests
                         Pole(lista, "bt_Ok").PerformClick()
                     End Sub)
         Assert.Equal({3}, towary.ZaznaczoneID)
+        Assert.Equal("CEMENT25 ▼", lk.Text)
+        f.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The option dialog of a filter link (fm_wybor_opcji for the contractors' features, fm_wybor_opcji_Dok for the documents)
+    ''' with its F8 filter: a tick on a row that the filter hides stays, an untick on a row chosen before stays when the filter
+    ''' closes, and OK takes the ticks of every row, shown or not.
+    ''' </summary>
+    <Fact>
+    Public Sub Opcje_FiltrF8_ZachowujeZaznaczeniaIOdznaczenia()
+        Dim f = Uruchom()
+        Dim zaznaczone As String() = Nothing
+        ' Ticks dodaj, filters to pokaz (dodaj hidden), unticks the one row shown and closes the filter; then filters to
+        ' pokaz again and presses OK.
+        Dim Wybierz = Sub(lk As LinkLabel, dodaj As String, pokaz As String)
+                          KliknijIOdpowiedz(Sub() Wywolaj(lk, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(lk.Links(0))),
+                                            Function(okno)
+                                                Dim lista As CheckedListBox = Pole(okno, "chl_opcje")
+                                                lista.SetItemChecked(lista.Items.IndexOf(dodaj), True)
+                                                For Each zamknij In {False, True}
+                                                    Wywolaj(okno, "OnKeyDown", New KeyEventArgs(Keys.F8))
+                                                    Pole(okno, "tx_F8").Text = pokaz
+                                                    Pole(okno, "bt_F8_OK").PerformClick()
+                                                    If zamknij Then Exit For
+                                                    lista.SetItemChecked(0, False)
+                                                    Pole(okno, "bt_F8_Zamknij").PerformClick()
+                                                    zaznaczone = lista.CheckedItems.Cast(Of String).ToArray
+                                                Next
+                                                Pole(okno, "bt_OK").PerformClick()
+                                                Return True
+                                            End Function)
+                      End Sub
+        f.OpcKhCecha.ZaznaczID(New Integer() {1}) ' VIP
+        Wybierz(f.lk_KhCecha, "Eksport", "VIP")
+        Assert.Equal({"Eksport"}, zaznaczone)
+        Assert.Equal({3}, f.OpcKhCecha.ZaznaczoneID)
+
+        f.OpcDokWybor.ZaznaczID(&H20000) ' FS
+        Wybierz(f.lk_Dokumenty, "FSd - Faktura Sprzedaży detaliczna", "FS - F")
+        Assert.Equal({"FSd - Faktura Sprzedaży detaliczna"}, zaznaczone)
+        Assert.Equal({&H20001}, f.OpcDokWybor.ZaznaczoneID)
         f.Close()
     End Sub
 End Class

@@ -3,9 +3,9 @@ Imports System.Threading
 
 ''' <summary>
 ''' Templates of a summary (bt_zapisz / bt_otworz with fm_OtworzSzablonZestawienia, rows of ralsaza_konfiguracja written
-''' by Konfiguracja_RALSAZA) and their conversion UpdateTo3_20; WriteConfig's own transaction; the configuration window
-''' and the user check at start; the update check on a version file of this machine. Each test puts back the rows (and
-''' the id counter in ins_Ident) it changed.
+''' by Konfiguracja_RALSAZA) and their conversion UpdateTo3_20; WriteConfig's own transaction; the table as the constructor
+''' finds it; the configuration window and the user check at start; the update check on a version file of this machine.
+''' Each test puts back the rows (and the id counter in ins_Ident) it changed.
 ''' </summary>
 Public Class SzablonyKonfiguracjaTests
 
@@ -167,6 +167,43 @@ Public Class SzablonyKonfiguracjaTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The constructor on a configuration table that does not exist yet, that has the old schema (no SL columns) and no
+    ''' rows, or that cannot be read (a column of the row query missing): the first two are made ready and take a save, the
+    ''' last is left as it is, rows and all. All of it in a transaction that is rolled back.
+    ''' </summary>
+    <Theory>
+    <InlineData("DROP TABLE dbo.ralsaza_konfiguracja", True)>
+    <InlineData("DELETE FROM dbo.ralsaza_konfiguracja|ALTER TABLE dbo.ralsaza_konfiguracja DROP COLUMN konf_strSL12", True)>
+    <InlineData("ALTER TABLE dbo.ralsaza_konfiguracja DROP COLUMN konf_bool9", False)>
+    Public Sub Konfiguracja_TabelaBrakujacaStaraLubNieczytelna(zmiana As String, zapis As Boolean)
+        Dim f = Uruchom() ' answers the messages of a failure
+        Using polaczenie As New SqlConnection(New SqlConnectionStringBuilder With {.DataSource = Serwer, .InitialCatalog = Baza, .UserID = LoginSQL, .Password = HasloSQL}.ConnectionString)
+            polaczenie.Open()
+            Dim transakcja = polaczenie.BeginTransaction
+            Dim wierszy = Function()
+                              Dim w As Object = -1
+                              sql_Select_Value(polaczenie, True, w, "SELECT COUNT(*) AS w FROM dbo.ralsaza_konfiguracja", "w", "", transakcja, 30, Nothing)
+                              Return CInt(w)
+                          End Function
+            Try
+                Assert.True(sql_Exec(polaczenie, True, zmiana.Split("|"c), "Błąd zmiany tabeli w teście", transakcja, Nothing, 30))
+                Dim przed = If(zapis, 0, wierszy())
+                Dim k As New Konfiguracja_RALSAZA(polaczenie, 14, Form1.ProgramNumer, transakcja) With {.VStr1 = "próba"}
+                Assert.Equal(zapis, k.WriteConfig(Nothing, transakcja))
+                If zapis Then
+                    Assert.Equal("próba", New Konfiguracja_RALSAZA(polaczenie, 14, Form1.ProgramNumer, transakcja).VStr1)
+                Else
+                    Assert.True(przed > 0)
+                    Assert.Equal(przed, wierszy())
+                End If
+            Finally
+                transakcja.Rollback()
+                f.Close()
+            End Try
+        End Using
+    End Sub
+
     Private Shared Function Widoczne(pola As List(Of PolaWlasne), nazwa As String) As Boolean
         Return pola.First(Function(p) p.NazwaPola = nazwa).TypPola > 0
     End Function
@@ -285,7 +322,7 @@ Public Class SzablonyKonfiguracjaTests
             If wersja > 0 Then
                 File.WriteAllText(plik, "<AktualneWersje><ZestawienieSprzedazy><Wersja>" & wersja & "</Wersja><WersjaStr>Wersja " & wersja &
                                   "</WersjaStr><WersjaGTmin>4000</WersjaGTmin><WersjaGTmax>5000</WersjaGTmax><WersjaUprawnien>450</WersjaUprawnien>" &
-                                  "<URL></URL><URLmd5></URLmd5><WWW>http://127.0.0.1/</WWW></ZestawienieSprzedazy></AktualneWersje>")
+                                  "<URL>" & New Uri(plik).AbsoluteUri & "</URL><URLmd5></URLmd5><WWW>http://127.0.0.1/</WWW></ZestawienieSprzedazy></AktualneWersje>")
             End If
             Assert.Equal(wersja > 0, f.NowaWersja.Init(New Uri(plik).AbsoluteUri, Form1.Reg_Proj_XML, 1, False, f.PomocToolStripMenuItem, f.pg1, f.pic_NewVersion, f.pg_txt,
                                                        Form1.MinWersjaUprawenien, Form1.WersjaProgramu, "", Nothing))
@@ -297,6 +334,11 @@ Public Class SzablonyKonfiguracjaTests
             Kliknij(f.PomocToolStripMenuItem.DropDownItems("UpdateToolStripMenuItem"))
             Assert.Contains(Komunikaty, Function(t) t.Contains(komunikat))
             Assert.Equal(nowa, f.pic_NewVersion.Visible)
+            If nowa Then
+                ' The version file gives no MD5 of the update (here the version file itself): it is refused, not run.
+                Assert.False(f.NowaWersja.DownloadUpdateFiles())
+                Assert.Contains(Komunikaty, Function(t) t.Contains("Błąd sprawdzania sumy MD5"))
+            End If
         Finally
             rejestr.WriteRegConfigKey("LastUpdateCheck", ostatnieSprawdzenie)
             File.Delete(plik)

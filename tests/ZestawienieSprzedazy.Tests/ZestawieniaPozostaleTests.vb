@@ -122,6 +122,8 @@ Public Class ZestawieniaPozostaleTests
 
     <Fact>
     Public Sub Opcje_WalutaPlatnoscIRodzajDaty()
+        ' A menu not yet initialised refuses items instead of failing.
+        Assert.False(New ComboMenuBox().Dodaj(New List(Of ComboMenuBox.cMenuItemPoz) From {New ComboMenuBox.cMenuItemPoz(1, "PLN")}))
         Dim f = Otworz(9)
         f.ch_koszt.Checked = True
         f.ch_zysk.Checked = True
@@ -267,6 +269,8 @@ Public Class ZestawieniaPozostaleTests
         f.OpcWystawil.ZaznaczID(-1)
         f.OpcKhCecha.ZaznaczID(New Integer() {0, 3}) ' contractors without a feature, or with 'Eksport'
         Assert.Equal(3150D, Razem())
+        f.OpcKhCecha.ZaznaczID(Chr(253) & "3") ' an id string whose first piece is empty: only 'Eksport', not '(brak)' too
+        Assert.Equal({3}, f.OpcKhCecha.ZaznaczoneID)
         f.OpcKhCecha.ZaznaczID(-1)
         f.cmb_miasto.SelectedItem = "Gdańsk"
         Assert.Equal(2680D, Razem())
@@ -280,6 +284,8 @@ Public Class ZestawieniaPozostaleTests
         Wywolaj(f.tx_left_filtr, "OnKeyDown", New KeyEventArgs(Keys.Enter))
         Assert.Equal({2}, f.OpcFirma.ZaznaczoneID)
         Assert.Equal(2100D, Razem())
+        f.OpcFirma.ZaznaczID(Chr(253) & "2")
+        Assert.Equal({2}, f.OpcFirma.ZaznaczoneID)
         f.Close()
     End Sub
 End Class
