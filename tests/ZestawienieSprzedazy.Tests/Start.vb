@@ -78,6 +78,17 @@ Public Module Start
         Return If(p IsNot Nothing, p.GetValue(o), o.GetType.GetField(nazwa, wszystkie).GetValue(o))
     End Function
 
+    ''' <summary>The text of the last balloon that TipShowUni showed through ToolTip1 (Mono keeps it in the ToolTip's
+    ''' own window).</summary>
+    Public Function Podpowiedz(f As Form1) As String
+        Return CType(Pole(f.ToolTip1, "tooltip_window"), Control).Text
+    End Function
+
+    ''' <summary>A figure of a result or totals cell; an empty (NULL) cell is 0.</summary>
+    Public Function D(o As Object) As Decimal
+        Return If(IsDBNull(o), 0D, CDec(o))
+    End Function
+
     Public Function Wywolaj(o As Object, nazwa As String, ParamArray args() As Object) As Object
         Return o.GetType.GetMethod(nazwa, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(o, args)
     End Function

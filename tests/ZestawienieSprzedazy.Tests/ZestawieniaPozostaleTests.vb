@@ -31,16 +31,6 @@ Public Class ZestawieniaPozostaleTests
         Return wiersze
     End Function
 
-    ''' <summary>The text of the last balloon that TipShowUni showed through ToolTip1 (Mono keeps it in the ToolTip's
-    ''' own window).</summary>
-    Private Shared Function Podpowiedz(f As Form1) As String
-        Return CType(Pole(f.ToolTip1, "tooltip_window"), Control).Text
-    End Function
-
-    Private Shared Function D(o As Object) As Decimal
-        Return If(IsDBNull(o), 0D, CDec(o))
-    End Function
-
     <Fact>
     Public Sub Wystawcy_KwartalnieZIlosciaDokumentow_ZakupWgOdbierajacego()
         Dim f = Otworz(8, 3)

@@ -23,7 +23,7 @@ Public Class ZestawieniaTests
     ''' <summary>Clicks Wylicz; the summary must finish ("Gotowe") and the grid show every result row.</summary>
     Private Shared Sub Wylicz(f As Form1)
         Kliknij(f.bt_wylicz)
-        Assert.Equal("Gotowe", CType(Pole(f.ToolTip1, "tooltip_window"), Control).Text)
+        Assert.Equal("Gotowe", Podpowiedz(f))
         Assert.Equal(Form1.DTwynik.Rows.Count, f.dgv.Rows.Count)
     End Sub
 
@@ -35,10 +35,6 @@ Public Class ZestawieniaTests
     ''' <summary>Values of the given columns in the totals grid dgv2.</summary>
     Private Shared Function Suma(f As Form1, ParamArray kolumny() As String) As Decimal()
         Return kolumny.Select(Function(k) D(f.dgv2.Rows(0).Cells(k).Value)).ToArray
-    End Function
-
-    Private Shared Function D(o As Object) As Decimal
-        Return If(IsDBNull(o), 0D, CDec(o))
     End Function
 
     <Fact>
