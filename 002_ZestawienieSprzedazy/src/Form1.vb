@@ -7,7 +7,6 @@ Imports ADODB
 Imports System.Math
 Imports OfficeOpenXml
 Imports OfficeOpenXml.Style
-Imports ZestawienieSprzedazy.ReportConstructorSummaryEx
 Imports System.Drawing.Printing
 Imports System.Threading
 Imports System.IO
@@ -327,9 +326,9 @@ Partial Public Class Form1
         Dim idx As Integer
 
         Dim TE() As String = strPar.Split(","c)
-        For Each agx As String In TE
+        For Each Czesc As String In TE
             tmpInt = 0
-            If Integer.TryParse(agx, tmpInt) AndAlso tmpInt <> 0 Then
+            If Integer.TryParse(Czesc, tmpInt) AndAlso tmpInt <> 0 Then
                 idx = tbl.Length
                 ReDim Preserve tbl(idx)
                 tbl(idx) = tmpInt
@@ -366,7 +365,7 @@ Partial Public Class Form1
     ''' or malformed value is replaced with the default and saved.
     ''' </summary>
     Friend Sub UstalCoWidacKolumny()
-        If String.IsNullOrEmpty(konf.VStrL10) OrElse Not konf.VStrL10.Contains(CStr(Chr(253))) Then
+        If String.IsNullOrEmpty(konf.VStrL10) OrElse Not konf.VStrL10.Contains(Chr(253)) Then
             konf.VStrL10 = "10,11,12" & Chr(253) & "10,11,14"
             konf.WriteConfig(Nothing, Nothing)
         End If
@@ -744,7 +743,7 @@ Partial Public Class Form1
 
         ' The link is limited to 150 pixels less than the form's width at this moment; resizing
         ' the form later does not change the limit.
-        lk_Kontrahent.MaximumSize = New Size(New Point(Width - 150, 15))
+        lk_Kontrahent.MaximumSize = New Size(Width - 150, 15)
         If init_form Then init_form = OpcFirma.Init(lk_Kontrahent, Me, "Wybierz Firmę", Myconn.SqlConn, Wybor_OpcjiKhTw.enumRodzajListy.Kontrahenci, Wybor_OpcjiKhTw.enumAktywnosc.Dowolny, "",
                                        True, True, "dowlony", True,
                                        ToolTip1, Nothing)
@@ -834,7 +833,7 @@ Partial Public Class Form1
 
         If init_form Then
             ' The user's default warehouse GTMagazynId is passed as a one-element array.
-            OpcMag.ZaznaczID(New Integer(0) {Myconn.GTMagazynId})
+            OpcMag.ZaznaczID(New Integer() {Myconn.GTMagazynId})
 
             ' "(dowolne)" takes index 0, which is selected below; city names start at index 1.
             cmb_miasto.Items.Add("(dowolne)")
@@ -1010,7 +1009,7 @@ Partial Public Class Form1
                         dot = od
                         nz = dt2str(dot, Daty2StrEnum.Dt2StrPolska)
                     Case OkresyEnum.Tydzien
-                        If od.DayOfWeek = 0 Then
+                        If od.DayOfWeek = DayOfWeek.Sunday Then
                             dot = od
                         Else
                             ' Weeks end on Sunday (DayOfWeek 0). Example: a Wednesday (3) runs 4
@@ -1137,7 +1136,6 @@ Partial Public Class Form1
 
 
     Private Sub bt_wylicz_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bt_wylicz.Click
-        Dim lenb As Integer
         Dim okres As OkresyEnum
         Dim constrzest As OkresyStructure
 
@@ -1173,7 +1171,7 @@ Partial Public Class Form1
         Dim GridtmpRow As DataRow
         Dim firstRow As DataRow
 
-        Dim sprzedaz_grup As Boolean
+        Dim czy_nowy_wiersz As Boolean
         Dim czy_jest_dok_razem As Boolean
         Dim czy_jest_dok_sp As Boolean
         Dim czy_jest_dok_zak As Boolean
@@ -1186,8 +1184,8 @@ Partial Public Class Form1
         Dim opt_ZT As Boolean
         Dim opt_MPP As Boolean
         Dim czy_liczyc_kosztSprzedazy As Boolean
-        Dim czy_rok_rok As Boolean
-        Dim czyj_okres_sprz As Boolean
+        Dim czy_nazwa_kh As Boolean
+        Dim czy_nazwa_pelna_kh As Boolean
 
         Dim ostIndex As Integer
         Dim GridSpr As New DataTable
@@ -1498,8 +1496,7 @@ Partial Public Class Form1
                         okresy.Add(constrzest)
 
                         For Each dat In LOkres.PrzedzialDatLst
-                            lenb = okresy.Count
-                            constrzest.Id = lenb + 1
+                            constrzest.Id = okresy.Count + 1
                             constrzest.DataOd = dat.DataOd
                             constrzest.DataDo = dat.DataDo
                             constrzest.Nazwa = dt2str(dat.DataOd, Daty2StrEnum.Dt2StrPolska) & " - " & dt2str(dat.DataDo, Daty2StrEnum.Dt2StrPolska)
@@ -1558,14 +1555,14 @@ Partial Public Class Form1
                                 ' chosen or field 17 is not. Field 21 gets width 230 when
                                 ' field 17 is chosen. A negative TypPola hides the column (see
                                 ' the width and visibility rules below).
-                                czy_rok_rok = (JestWybranePole(11, KhPola) OrElse Not JestWybranePole(17, KhPola))
-                                czyj_okres_sprz = JestWybranePole(17, KhPola)
+                                czy_nazwa_kh = (JestWybranePole(11, KhPola) OrElse Not JestWybranePole(17, KhPola))
+                                czy_nazwa_pelna_kh = JestWybranePole(17, KhPola)
                                 For Each pwl In DokPola
                                     If pwl.IDPola = 11 Then
-                                        pwl.TypPola = 230 * If(czy_rok_rok, 1, -1)
+                                        pwl.TypPola = 230 * If(czy_nazwa_kh, 1, -1)
                                     End If
                                     If pwl.IDPola = 21 Then
-                                        pwl.TypPola = 230 * If(czyj_okres_sprz, 1, -1)
+                                        pwl.TypPola = 230 * If(czy_nazwa_pelna_kh, 1, -1)
                                     End If
                                 Next
 
@@ -2719,7 +2716,7 @@ Partial Public Class Form1
 
                                 For Each GridSpRowSpr In GridSP.Rows
 
-                                    sprzedaz_grup = False
+                                    czy_nowy_wiersz = False
                                     ' Rows from every period merge on the primary key
                                     ' dok_PlatnikId, so one object keeps one row across all
                                     ' period columns. The key expression in the data query
@@ -2729,7 +2726,7 @@ Partial Public Class Form1
                                     GridtmpRow = DTwynik.Rows.Find(GridSpRowSpr("dok_PlatnikId"))
 
                                     If GridtmpRow Is Nothing Then
-                                        sprzedaz_grup = True
+                                        czy_nowy_wiersz = True
                                         GridtmpRow = DTwynik.NewRow
 
                                         GridtmpRow("dok_PlatnikId") = GridSpRowSpr("dok_PlatnikId")
@@ -2831,7 +2828,7 @@ Partial Public Class Form1
                                     ' New rows are added only after all their period cells are
                                     ' set. Rows already in the table were updated in place
                                     ' through Find.
-                                    If sprzedaz_grup Then
+                                    If czy_nowy_wiersz Then
 
                                         DTwynik.Rows.Add(GridtmpRow)
 
@@ -3869,7 +3866,7 @@ Partial Public Class Form1
         System.Windows.Forms.Application.DoEvents()
         fmZdj.Close()
     End Sub
-    Private Sub Form_SizeChange(ByVal sendes As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
+    Private Sub Form_SizeChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         If LbgwLogResult_work = True Then
             ' When the main form is minimized, the photo window loses TopMost so it does not stay
             ' above other programs. Restoring raises it again, and after 500 ms the focus goes
@@ -3921,7 +3918,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Bound to RowEnter, so the photo also follows keyboard navigation, not only clicks.
     ''' </summary>
-    Private Sub dgv_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv.RowEnter
+    Private Sub dgv_RowEnter(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv.RowEnter
         If LbgwLogResult_work = True Then
             If e.RowIndex >= 0 _
                 AndAlso IsDBNull(dgv.Rows(e.RowIndex).Cells("dok_PlatnikId").Value) = False _
@@ -4029,7 +4026,7 @@ Partial Public Class Form1
         End If
 
         Myconn.GTNazwaPodmiotu = fm_konfig.SQLWybranyPodmiot
-        Myconn.GTPodmiotIdx = CInt(fm_konfig.SQLIntWybranyPodmiot)
+        Myconn.GTPodmiotIdx = fm_konfig.SQLIntWybranyPodmiot
         Myconn.SqlBaza = fm_konfig.SQLWybranaBaza
         Myconn.SqlLogin = fm_konfig.SQLServerLogin.Trim
         Myconn.SqlHaslo = fm_konfig.SQLServerHaslo
@@ -4922,7 +4919,7 @@ Partial Public Class Form1
         End If
 
         ' parOpcje(0) holds date ranges separated by "%", each written as "from|to".
-        Dim tSymbFirm As String() = parOpcje(0).Split(CType("%", Char))
+        Dim tOkresy As String() = parOpcje(0).Split("%"c)
 
         OpcFirma.ZaznaczID(parOpcje(1))
         ' VInt1 = -3 means a list of ranges, and entries without exactly two parts are skipped. -2
@@ -4930,8 +4927,8 @@ Partial Public Class Form1
         If k.VInt1 = -3 Then
             LOkres.PrzedzialDatLst.Clear()
 
-            For Each sOkres In tSymbFirm
-                Dim tDaty() As String = sOkres.Split(CType("|", Char))
+            For Each sOkres In tOkresy
+                Dim tDaty() As String = sOkres.Split("|"c)
                 If tDaty.Length = 2 Then
                     Dim DataOd As Date = Str2Date(tDaty(0), Str2DateEnum.BrakWyboru)
                     Dim DataDo As Date = Str2Date(tDaty(1), Str2DateEnum.BrakWyboru)
@@ -4947,15 +4944,15 @@ Partial Public Class Form1
 
             ' With several ranges, the period becomes undefined. A single entry without exactly
             ' two parts leaves the current period as it is.
-            If tSymbFirm.Length = 1 Then
-                Dim tDaty() As String = tSymbFirm(0).Split(CType("|", Char))
+            If tOkresy.Length = 1 Then
+                Dim tDaty() As String = tOkresy(0).Split("|"c)
                 If tDaty.Length = 2 Then
                     Dim DataOd As Date = Str2Date(tDaty(0), Str2DateEnum.BrakWyboru)
                     Dim DataDo As Date = Str2Date(tDaty(1), Str2DateEnum.BrakWyboru)
-                    If k.VInt1 < 0 Then k.VInt1 = 0
+                    If k.VInt1 < 0 Then k.VInt1 = enumWyborDatyOkresyZst.Nieokreslony
                     ' A range bounded by 1900-01-01 or 2099-12-31, or a negative kind, is forced
                     ' to kind 0.
-                    If DataOd = New Date(1900, 1, 1) Or DataDo = New Date(2099, 12, 31) Then k.VInt1 = 0
+                    If DataOd = New Date(1900, 1, 1) Or DataDo = New Date(2099, 12, 31) Then k.VInt1 = enumWyborDatyOkresyZst.Nieokreslony
                     LOkres.ZmienOkresWyswietlany(CType(k.VInt1, enumWyborDatyOkresyZst), DataOd, DataDo)
                 End If
             Else
