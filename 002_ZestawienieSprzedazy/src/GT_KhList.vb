@@ -450,15 +450,15 @@ Public Class GT_KhList
     Private Sub fm_GTDokList_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The form grows to at least 80% of the working area and is centred. On a 1920x1040 area
         ' it becomes at least 1536x832, placed at (192,104).
-        Dim worlArea As Rectangle = Screen.GetWorkingArea(Me.Location)
+        Dim ScreenArea As Rectangle = Screen.GetWorkingArea(Me.Location)
         Dim MinSzer As Integer
         Dim MinWys As Integer
 
-        MinSzer = Int(worlArea.Width * 0.8)
-        MinWys = Int(worlArea.Height * 0.8)
+        MinSzer = Int(ScreenArea.Width * 0.8)
+        MinWys = Int(ScreenArea.Height * 0.8)
         '
         Me.Size = New Size(If(Me.Size.Width < MinSzer, MinSzer, Me.Size.Width), If(Me.Size.Height < MinWys, MinWys, Me.Size.Height))
-        Me.Location = New Point(CInt(Int((worlArea.Width - Me.Size.Width) / 2)), CInt(Int((worlArea.Height - Me.Size.Height) / 2)))
+        Me.Location = New Point(CInt(Int((ScreenArea.Width - Me.Size.Width) / 2)), CInt(Int((ScreenArea.Height - Me.Size.Height) / 2)))
     End Sub
     '
 
@@ -660,8 +660,8 @@ Public Class GT_KhList
         ' Letters, digits, Space, Backspace and the OEM punctuation keys (186-192, 219-222) extend
         ' the search. Any other key clears it. Shift alone keeps the text, and e.Handled stops the
         ' grid acting on a handled key.
-        If (e.KeyCode >= Keys.A And e.KeyCode <= Keys.Z) Or (e.KeyCode >= Keys.D0 And e.KeyCode <= Keys.D9) Or e.KeyCode = Keys.Space Or e.KeyCode = Keys.Back Or (e.KeyCode >= 186 And e.KeyCode <= 192) _
-           Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Menu Or (e.KeyCode >= 219 AndAlso e.KeyCode <= 222) Then
+        If (e.KeyCode >= Keys.A And e.KeyCode <= Keys.Z) Or (e.KeyCode >= Keys.D0 And e.KeyCode <= Keys.D9) Or e.KeyCode = Keys.Space Or e.KeyCode = Keys.Back Or (e.KeyCode >= Keys.OemSemicolon And e.KeyCode <= Keys.Oemtilde) _
+           Or e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.Menu Or (e.KeyCode >= Keys.OemOpenBrackets AndAlso e.KeyCode <= Keys.Oemquotes) Then
             ' Jak naciśnięto dowolny znak to traktuje jako szukanie
             Select Case e.KeyCode
                 Case Keys.Back
@@ -749,8 +749,8 @@ Public Class GT_KhList
     End Sub
     '
     Private Sub dgv_dok_KeyDown(sender As Object, e As KeyEventArgs) Handles dgv_dok.KeyDown
-        Dim SchowajKolumne As String = ""
-        Dim SzukajItem As Boolean = False
+        Dim SzukajKolumna As String = ""
+        Dim Obsluzony As Boolean = False
 
         If PrgInit Then
 
@@ -759,31 +759,31 @@ Public Class GT_KhList
                 ' search it is appended to the text instead, so "JAN K" can be typed.
                 If e.KeyCode = Keys.Space AndAlso String.IsNullOrEmpty(SzukajTekst) Then
                     WybierzZaznaczoneToolStripMenuItem_Click(Nothing, Nothing)
-                    SzukajItem = True
+                    Obsluzony = True
                 End If
             Else
                 If e.KeyCode = Keys.Enter Then
                     bt_Ok_Click(Nothing, Nothing)
-                    SzukajItem = True
+                    Obsluzony = True
                 End If
             End If
             '
             If e.KeyCode = Keys.Home Then
                 If dgv_dok.Rows.Count > 0 Then
                     dgv_dok.CurrentCell = dgv_dok.Rows(0).Cells("Symbol")
-                    SzukajItem = True
+                    Obsluzony = True
                 End If
             End If
             '
             If e.KeyCode = Keys.End Then
                 If dgv_dok.Rows.Count > 0 Then
                     dgv_dok.CurrentCell = dgv_dok.Rows(dgv_dok.Rows.Count - 1).Cells("Symbol")
-                    SzukajItem = True
+                    Obsluzony = True
                 End If
             End If
             '
             ' Jak coś zostało akceptowalne to zakończ procedure
-            If SzukajItem Then
+            If Obsluzony Then
                 e.Handled = True
 
                 SzukajTekst = ""
@@ -803,18 +803,18 @@ Public Class GT_KhList
             End If
             '
             If dgv_dok.SortedColumn IsNot Nothing Then
-                SchowajKolumne = dgv_dok.SortedColumn.Name
+                SzukajKolumna = dgv_dok.SortedColumn.Name
                 '
-                If SchowajKolumne.ToUpper = "NAZWA" Or SchowajKolumne.ToUpper = "ADRES" Or SchowajKolumne.ToUpper = "MIASTO" Or SchowajKolumne.ToUpper = "NIP" Or SchowajKolumne.ToUpper = "SYMBOL" Then
+                If SzukajKolumna.ToUpper = "NAZWA" Or SzukajKolumna.ToUpper = "ADRES" Or SzukajKolumna.ToUpper = "MIASTO" Or SzukajKolumna.ToUpper = "NIP" Or SzukajKolumna.ToUpper = "SYMBOL" Then
                 Else
-                    SchowajKolumne = ""
+                    SzukajKolumna = ""
                 End If
             Else
-                SchowajKolumne = "Symbol"
+                SzukajKolumna = "Symbol"
             End If
             '
-            If Not String.IsNullOrEmpty(SchowajKolumne) Then
-                lb_Tekst.Text = "Szukaj (" & SchowajKolumne & "): " & SzukajTekst
+            If Not String.IsNullOrEmpty(SzukajKolumna) Then
+                lb_Tekst.Text = "Szukaj (" & SzukajKolumna & "): " & SzukajTekst
                 lb_Tekst.Visible = True
                 SzukajTekst = SzukajTekst.ToUpper
             Else
@@ -827,8 +827,8 @@ Public Class GT_KhList
             For i As Integer = 0 To dgv_dok.Rows.Count - 1
                 ' This is an upper-case prefix compare against the uppercased search text. These
                 ' columns come through ISNULL or as '' literals, so there is no null to convert.
-                If Microsoft.VisualBasic.Left(dgv_dok.Rows(i).Cells(SchowajKolumne).Value.ToString.ToUpper, SzukajTekst.Length) = SzukajTekst Then
-                    dgv_dok.CurrentCell = dgv_dok.Rows(i).Cells(SchowajKolumne)
+                If Microsoft.VisualBasic.Left(dgv_dok.Rows(i).Cells(SzukajKolumna).Value.ToString.ToUpper, SzukajTekst.Length) = SzukajTekst Then
+                    dgv_dok.CurrentCell = dgv_dok.Rows(i).Cells(SzukajKolumna)
                     Exit For
                 End If
             Next
@@ -894,7 +894,7 @@ Public Class GT_KhList
         ' "(dowolny)" is unticked only when it and at least one other row are both ticked. The
         ' "(brak)" row, kh_rodzaj -1, counts as such a row here. Only one "(dowolny)" row exists,
         ' so the loop stops at the first one.
-        Dim IloscTrue As Boolean = False
+        Dim Dowolny As Boolean = False
         Dim KhFizyczny As Boolean = False
 
         If LBDowolny Then
@@ -904,11 +904,11 @@ Public Class GT_KhList
                 End If
                 '
                 If (DtKh.Rows(i)("kh_rodzaj") = -2) AndAlso CBool(DtKh.Rows(i)("Zaznacz")) Then
-                    IloscTrue = True
+                    Dowolny = True
                 End If
             Next
             '
-            If IloscTrue Then  ' Jak jest co najmniej jeden kontrahent zaznaczony kasuje dowolny
+            If Dowolny Then  ' Jak jest co najmniej jeden kontrahent zaznaczony kasuje dowolny
                 If KhFizyczny Then
                     For i As Integer = 0 To DtKh.Rows.Count - 1
                         If DtKh.Rows(i)("kh_rodzaj") = -2 Then
@@ -1019,7 +1019,6 @@ Public Class GT_KhList
         If PrgInit Then
             ' Builds the WHERE from the filters, reloads DtKh, lays out the columns again, and
             ' restores the F8 filter and the current row.
-            Dim IdFlagi As Integer = cmbM_Flaga.WybraneId
             '
             SQLWhere = "WHERE K.kh_Jednorazowy=0 " & IIf(KhAktywni = True, " AND K.kh_Zablokowany=0", "") & IIf(KhPotencjalni = True, "", " AND K.kh_Potencjalny=0")
             '

@@ -374,36 +374,36 @@ Public Class GT_TwList
 
     Private Sub dgv_dok_KeyDown(sender As Object, e As KeyEventArgs) Handles dgv_dok.KeyDown
         ' Rozpoznanie przycisków w DGV - enter, spacja, szukanie tekstowe
-        Dim Handeld As Boolean = False
+        Dim Obsluzony As Boolean = False
         If PrgInit Then
             If TwMultiWybor Then
                 ' obsługa SPACE - bo SPACE nie zaznacza w multiselect elementu
                 If e.KeyCode = Keys.Space AndAlso String.IsNullOrEmpty(SzukajTekst) Then
                     WybierzZaznaczoneToolStripMenuItem_Click(Nothing, Nothing)
-                    Handeld = True
+                    Obsluzony = True
                 End If
             Else
                 If e.KeyCode = Keys.Enter Then
                     bt_Ok_Click(Nothing, Nothing)
-                    Handeld = True
+                    Obsluzony = True
                 End If
             End If
 
             If e.KeyCode = Keys.Home Then
                 If dgv_dok.Rows.Count > 0 Then
                     dgv_dok.CurrentCell = dgv_dok.Rows(0).Cells("Symbol")
-                    Handeld = True
+                    Obsluzony = True
                 End If
             End If
             If e.KeyCode = Keys.End Then
                 If dgv_dok.Rows.Count > 0 Then
                     dgv_dok.CurrentCell = dgv_dok.Rows(dgv_dok.Rows.Count - 1).Cells("Symbol")
-                    Handeld = True
+                    Obsluzony = True
                 End If
             End If
 
             ' A key handled here also ends any type-ahead search.
-            If Handeld Then
+            If Obsluzony Then
                 e.Handled = True
                 SzukajTekst = ""
                 KeyTime = Now()
@@ -416,26 +416,26 @@ Public Class GT_TwList
                     lb_Tekst.Text = ""
                     lb_Tekst.Visible = False
                 Else
-                    Dim SearchColumnIndex As String
+                    Dim SearchColumnName As String
                     ' The search uses the sorted column only if it is Nazwa or Symbol. Any other
                     ' sorted column turns searching off, and an unsorted grid searches Symbol.
                     If dgv_dok.SortedColumn IsNot Nothing Then
-                        SearchColumnIndex = dgv_dok.SortedColumn.Name
-                        If Not (SearchColumnIndex.ToUpper = "NAZWA" Or SearchColumnIndex.ToUpper = "SYMBOL") Then SearchColumnIndex = ""
+                        SearchColumnName = dgv_dok.SortedColumn.Name
+                        If Not (SearchColumnName.ToUpper = "NAZWA" Or SearchColumnName.ToUpper = "SYMBOL") Then SearchColumnName = ""
                     Else
-                        SearchColumnIndex = "Symbol"
+                        SearchColumnName = "Symbol"
                     End If
 
-                    If Not String.IsNullOrEmpty(SearchColumnIndex) Then
-                        lb_Tekst.Text = "Szukaj (" + SearchColumnIndex + "): " + SzukajTekst
+                    If Not String.IsNullOrEmpty(SearchColumnName) Then
+                        lb_Tekst.Text = "Szukaj (" + SearchColumnName + "): " + SzukajTekst
                         lb_Tekst.Visible = True
                         ' The text is upper-cased after it is shown, and the match is a
                         ' case-insensitive prefix. Typing "AB" lands on the first row, in display
                         ' order, whose value starts with "ab" or "AB".
                         SzukajTekst = SzukajTekst.ToUpper
                         For i As Integer = 0 To dgv_dok.Rows.Count - 1
-                            If Strings.Left(dgv_dok.Rows(i).Cells(SearchColumnIndex).Value.ToString.ToUpper, SzukajTekst.Length) = SzukajTekst Then
-                                dgv_dok.CurrentCell = dgv_dok.Rows(i).Cells(SearchColumnIndex)
+                            If Strings.Left(dgv_dok.Rows(i).Cells(SearchColumnName).Value.ToString.ToUpper, SzukajTekst.Length) = SzukajTekst Then
+                                dgv_dok.CurrentCell = dgv_dok.Rows(i).Cells(SearchColumnName)
                                 Exit For
                             End If
                         Next
@@ -457,9 +457,9 @@ Public Class GT_TwList
     End Sub
 
     Private Sub lk_Zaznacz_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lk_ZaznaczTw.LinkClicked
-        Dim Panel As LinkLabel = CType(sender, LinkLabel)
+        Dim LK As LinkLabel = CType(sender, LinkLabel)
 
-        CMnu_Zaznacz.Show(Panel, 0, Panel.Height)
+        CMnu_Zaznacz.Show(LK, 0, LK.Height)
     End Sub
 
     Private Sub ZaznaczWszystkieToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ZaznaczWszystkieToolStripMenuItem.Click
@@ -942,31 +942,30 @@ Public Class GT_TwList
     Private Function BitmapFromResource(nazwa As String) As Bitmap
         BitmapFromResource = Nothing
         ' wczytanie rysunku z zasobów
-        Dim BitmapResourca As Bitmap = Nothing
+        Dim BitmapResource As Bitmap = Nothing
         nazwa = Assembly.GetExecutingAssembly().GetName().Name + "." + nazwa
         Try
             Dim imageStream As Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(nazwa)
             If imageStream IsNot Nothing Then
                 ' Nothing is returned when the resource is missing or cannot be read as an image.
-                BitmapResourca = Image.FromStream(imageStream)
+                BitmapResource = Image.FromStream(imageStream)
             End If
         Catch ex As Exception
-            BitmapResourca = Nothing
+            BitmapResource = Nothing
         End Try
-        BitmapFromResource = BitmapResourca
+        BitmapFromResource = BitmapResource
     End Function
 
     Private Sub UstawDGV()
 
         Dim SQLWhereStr As String
         Dim SZapytanie As String
-        Dim EtiZew As DataRow
+        Dim FlagaRow As DataRow
         Dim CurId As Integer = -1
-        Dim gf As Integer = 0
+        Dim Pozycja As Integer = 0
 
         ' Ustawienie poprzez nałożenie filtrów SQL
         If Not PrgInit Then Exit Sub
-        Dim ZewId As Integer = cmbM_Flaga.WybraneId
 
         ' "1=1" lets every later condition start with AND.
         SQLWhereStr = "WHERE 1=1 " & IIf(TwAktywne, " AND T.tw_Zablokowany=0", "")
@@ -1002,9 +1001,9 @@ Public Class GT_TwList
                 SQLWhereStr += "0"
             Else
                 ' The chosen flg_id is turned into its flg_Numer by looking it up in DtFlagi.
-                For Each EtiZew In DtFlagi.Rows
-                    If EtiZew("flg_id") = cmbM_Flaga.WybraneId Then
-                        SQLWhereStr += EtiZew("flg_Numer").ToString
+                For Each FlagaRow In DtFlagi.Rows
+                    If FlagaRow("flg_id") = cmbM_Flaga.WybraneId Then
+                        SQLWhereStr += FlagaRow("flg_Numer").ToString
                         Exit For
                     End If
                 Next
@@ -1023,8 +1022,8 @@ Public Class GT_TwList
         End If
 
         ' PrgInit is cleared while DtTw is rebuilt so grid handlers ignore the half-built grid. It
-        ' is set back at 1010 only when the query succeeds. Otherwise it stays False, and later
-        ' calls through lk_Odswiez_LinkClicked do nothing.
+        ' is set back after the columns are laid out, only when the query succeeds. Otherwise it
+        ' stays False, and later calls through lk_Odswiez_LinkClicked do nothing.
         PrgInit = False
 
         ' The current tw_id is kept before DtTw is cleared so the cursor can return to the same
@@ -1089,9 +1088,9 @@ Public Class GT_TwList
                 ' EditProgrammatically, so ticks change only through code: a column 0 click,
                 ' Space, double-click or the menu.
                 dgv_dok.Columns("Zaznacz").ReadOnly = False
-                ' gf gives the shown columns consecutive display positions in the order they are
-                ' set up here.
-                dgv_dok.Columns("Zaznacz").DisplayIndex = gf : gf += 1
+                ' Pozycja gives the shown columns consecutive display positions in the order they
+                ' are set up here.
+                dgv_dok.Columns("Zaznacz").DisplayIndex = Pozycja : Pozycja += 1
             End If
             If TwStatusWidoczny Then
                 dgv_dok.Columns("Status").Visible = True
@@ -1101,7 +1100,7 @@ Public Class GT_TwList
                 dgv_dok.Columns("Status").DefaultCellStyle.NullValue = Nothing
                 dgv_dok.Columns("Status").Resizable = DataGridViewTriState.NotSet
                 dgv_dok.Columns("Status").Width = 30
-                dgv_dok.Columns("Status").DisplayIndex = gf : gf += 1
+                dgv_dok.Columns("Status").DisplayIndex = Pozycja : Pozycja += 1
             End If
             If TwTypRodzajWidoczne Then
                 dgv_dok.Columns("Rodzaj").Visible = True
@@ -1111,27 +1110,27 @@ Public Class GT_TwList
                 dgv_dok.Columns("Rodzaj").DefaultCellStyle.NullValue = Nothing
                 dgv_dok.Columns("Rodzaj").Resizable = DataGridViewTriState.NotSet
                 dgv_dok.Columns("Rodzaj").Width = 40
-                dgv_dok.Columns("Rodzaj").DisplayIndex = gf : gf += 1
+                dgv_dok.Columns("Rodzaj").DisplayIndex = Pozycja : Pozycja += 1
             End If
             dgv_dok.Columns("Symbol").Visible = True
             dgv_dok.Columns("Symbol").HeaderText = "Symbol"
             dgv_dok.Columns("Symbol").FillWeight = 80
-            dgv_dok.Columns("Symbol").DisplayIndex = gf : gf += 1
+            dgv_dok.Columns("Symbol").DisplayIndex = Pozycja : Pozycja += 1
             dgv_dok.Columns("Nazwa").Visible = True
             dgv_dok.Columns("Nazwa").HeaderText = "Nazwa"
             dgv_dok.Columns("Nazwa").FillWeight = 120
-            dgv_dok.Columns("Nazwa").DisplayIndex = gf : gf += 1
+            dgv_dok.Columns("Nazwa").DisplayIndex = Pozycja : Pozycja += 1
             If TwGrupaWidoczna Then
                 dgv_dok.Columns("Grupa").Visible = True
                 dgv_dok.Columns("Grupa").HeaderText = "Grupa"
                 dgv_dok.Columns("Grupa").FillWeight = 70
-                dgv_dok.Columns("Grupa").DisplayIndex = gf : gf += 1
+                dgv_dok.Columns("Grupa").DisplayIndex = Pozycja : Pozycja += 1
             End If
             If TwOpisWidoczny Then
                 dgv_dok.Columns("Opis").Visible = True
                 dgv_dok.Columns("Opis").HeaderText = "Opis"
                 dgv_dok.Columns("Opis").FillWeight = 70
-                dgv_dok.Columns("Opis").DisplayIndex = gf : gf += 1
+                dgv_dok.Columns("Opis").DisplayIndex = Pozycja : Pozycja += 1
             End If
             If TwFlagiWidoczne Then
                 dgv_dok.Columns("FLW").Visible = True
@@ -1141,7 +1140,7 @@ Public Class GT_TwList
                 dgv_dok.Columns("FLW").DefaultCellStyle.NullValue = Nothing
                 dgv_dok.Columns("FLW").Resizable = DataGridViewTriState.NotSet
                 dgv_dok.Columns("FLW").Width = 30
-                dgv_dok.Columns("FLW").DisplayIndex = gf
+                dgv_dok.Columns("FLW").DisplayIndex = Pozycja
             End If
 
             PrgInit = True
