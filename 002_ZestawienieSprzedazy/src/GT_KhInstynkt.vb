@@ -873,11 +873,7 @@ Public Class GT_KhInstynkt
     End Function
 
     Public Sub InstynktKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-        Dim KhWybr As New DataTable
-
         If Linited Then
-            Dim WprowadzonyTekst As String = Lsb_Nazwa.Text
-
             ' F3 and F4 wait until a list choice is confirmed, and act only on a symbol found in
             ' the database.
             If e.KeyData = (Keys.F3) Then

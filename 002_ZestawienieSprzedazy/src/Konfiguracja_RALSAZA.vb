@@ -531,10 +531,9 @@ Public Class Konfiguracja_RALSAZA
         ' Saves every slot. With transSQL Nothing the method opens, commits or rolls back its own
         ' transaction. With a caller's transaction it leaves commit and rollback to the caller. A
         ' first save inserts the row and then updates it.
-        Dim DtKonfig As New DataTable
         Dim pMyConn_ As SqlClient.SqlConnection
         Dim tmpRKonfId As Integer
-        Dim InsiDict_Id As Integer
+        Dim InsIdent_Id As Integer
         Dim transSQLtmp As SqlTransaction
         Dim rslt As Boolean = True
 
@@ -573,14 +572,14 @@ Public Class Konfiguracja_RALSAZA
 
             ' The new konf_id comes from tbl_insIdent_max_id and must be above 0, or the save
             ' fails.
-            InsiDict_Id = tbl_insIdent_max_id(pMyConn_, "ralsaza_konfiguracja", 1, transSQLtmp)
+            InsIdent_Id = tbl_insIdent_max_id(pMyConn_, "ralsaza_konfiguracja", 1, transSQLtmp)
 
-            If InsiDict_Id > 0 Then
+            If InsIdent_Id > 0 Then
                 If sql_Exec(pMyConn_, True, "INSERT INTO ralsaza_konfiguracja (konf_id, konf_prgId, konf_konfId) VALUES (" + _
-                              InsiDict_Id.ToString + "," + PrgId.ToString + "," + KonfId.ToString + ")", "Błąd dodania konfiguracji programu", transSQLtmp, Nothing, 1500) Then
+                              InsIdent_Id.ToString + "," + PrgId.ToString + "," + KonfId.ToString + ")", "Błąd dodania konfiguracji programu", transSQLtmp, Nothing, 1500) Then
                     ' Set before the UPDATE; restored at the rollback step if the rest fails, so
                     ' the next save inserts again.
-                    RKonfId = InsiDict_Id
+                    RKonfId = InsIdent_Id
                 Else
                     rslt = False
                 End If
@@ -817,12 +816,12 @@ Public Class Konfiguracja_RALSAZA
                             If AddColumnData.Length > 0 AndAlso AddColumnData.Contains("konf_id") Then
 
                                 'aktualizacja zawartości listy pól do wstawienia do nowej tabeli
-                                Dim AddColumnPrefix As String = "INSERT INTO dbo.ralsaza_konfiguracja (" + AddColumnData + ")" + _
+                                Dim KopiujDaneSQL As String = "INSERT INTO dbo.ralsaza_konfiguracja (" + AddColumnData + ")" + _
                                         " SELECT " + AddColumnData + " FROM dbo.ralsaza_konfiguracja__tmp ;" + _
                                         " DROP TABLE dbo.ralsaza_konfiguracja__tmp;"
 
                                 ' The copy and the drop of the temporary table run as one batch.
-                                rslt = sql_Exec(pMyConn, rslt, AddColumnPrefix, "", transSQLSysTab, Nothing, 1500)
+                                rslt = sql_Exec(pMyConn, rslt, KopiujDaneSQL, "", transSQLSysTab, Nothing, 1500)
                                 If rslt Then
 
                                     'obliczenie ilości rekorów po wykonaniu Insert
@@ -886,7 +885,7 @@ Public Class Konfiguracja_RALSAZA
                 Optional sqlTrans As SqlTransaction = Nothing)
 
 
-        Dim iphDane As New DataTable
+        Dim DtCfg As New DataTable
         Dim pMyDt As New DataTable
         ' Stays 1 when the check itself fails, so the table is then never created anew.
         Dim ILTabel As Integer = 1
@@ -917,10 +916,10 @@ Public Class Konfiguracja_RALSAZA
 
 
         'wczytanie danych konfiguracji
-        If ILTabel > 0 AndAlso sql_Select(pMyConn, True, iphDane, "SELECT *, konf_bool9 as tmp1 FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=" + IdProgram.ToString + " AND konf_konfId=" + IdParam.ToString, Nothing, sqlTrans, 1500, Nothing) Then
+        If ILTabel > 0 AndAlso sql_Select(pMyConn, True, DtCfg, "SELECT *, konf_bool9 as tmp1 FROM dbo.ralsaza_konfiguracja WHERE konf_prgId=" + IdProgram.ToString + " AND konf_konfId=" + IdParam.ToString, Nothing, sqlTrans, 1500, Nothing) Then
             'sprawdzenie czy cos jest wczytane, jeśli nie 
 
-            If iphDane.Rows.Count < 1 Then
+            If DtCfg.Rows.Count < 1 Then
                 'Utworzenie nowej konfiguracji
 
                 'nadpisanie bieżącej konfiguracji wynikiem
@@ -939,7 +938,7 @@ Public Class Konfiguracja_RALSAZA
                 PMyConnection = pMyConn
                 Pinitialized = True
                 ' A row exists. Only the first row is used, and NULL columns get the slot markers.
-                rewrite_values(iphDane)
+                rewrite_values(DtCfg)
 
             End If
 

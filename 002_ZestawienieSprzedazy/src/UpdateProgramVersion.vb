@@ -135,21 +135,19 @@ Public Class UpdateProgramVersion
             RegUpd.Init(XMLNodeProject, False)
             dataczas = RegUpd.ReadRegConfigKey("LastUpdateCheck", "19800101")
             If Not dataczas Is Nothing Then
-                If dataczas IsNot Nothing Then
-                    If IsNumeric(dataczas) AndAlso dataczas.Trim.Length = 8 Then
-                        Dim DM As Integer = 1
-                        Dim DY As Integer = 1980
-                        Dim DD As Integer = 1
-                        Try
-                            DM = CInt(dataczas.Substring(6, 2))
-                            DD = CInt(dataczas.Substring(4, 2))
-                            DY = CInt(dataczas.Substring(0, 4))
-                            AutoUpdateDate = New Date(DY, DD, DM)
+                If IsNumeric(dataczas) AndAlso dataczas.Trim.Length = 8 Then
+                    Dim DM As Integer = 1
+                    Dim DY As Integer = 1980
+                    Dim DD As Integer = 1
+                    Try
+                        DD = CInt(dataczas.Substring(6, 2))
+                        DM = CInt(dataczas.Substring(4, 2))
+                        DY = CInt(dataczas.Substring(0, 4))
+                        AutoUpdateDate = New Date(DY, DM, DD)
 
-                        Catch ex As Exception
-                            AutoUpdateDate = New Date(1980, 1, 1)
-                        End Try
-                    End If
+                    Catch ex As Exception
+                        AutoUpdateDate = New Date(1980, 1, 1)
+                    End Try
                 End If
             End If
             DaysFromLastCheck = DateAndTime.DateDiff(DateInterval.Day, AutoUpdateDate, Date.Today)
@@ -249,16 +247,16 @@ Public Class UpdateProgramVersion
         Dim Doc As New XmlDocument()
         Dim Vers As String
         Dim VersDesc As String
-        Dim WersjaGTine As String
-        Dim WersjaGTinax As String
-        Dim WersjauzrObj As String
+        Dim WersjaGTmin As String
+        Dim WersjaGTmax As String
+        Dim WersjaUprawnien As String
         Dim LNewUrl As String
         Dim LNewUrlMd5 As String
         Dim LWWW As String
-        Dim VersGTin As Integer = -1
-        Dim VersGTinx As Integer = -1
+        Dim VersGTmin As Integer = -1
+        Dim VersGTmax As Integer = -1
         Dim VersObj As Integer = -1
-        Dim VersuzrObj As Integer
+        Dim VersUprawnien As Integer
         VersDesc = ""
         LNewUrl = ""
         LNewUrlMd5 = ""
@@ -271,24 +269,24 @@ Public Class UpdateProgramVersion
             ' Reading data from XML file using XmlNode object.
             Vers = FindDataXml(tmp(0), "Wersja").Trim
             VersDesc = FindDataXml(tmp(0), "WersjaStr").Trim
-            WersjaGTine = FindDataXml(tmp(0), "WersjaGTmin").Trim
-            WersjaGTinax = FindDataXml(tmp(0), "WersjaGTmax").Trim
-            WersjauzrObj = FindDataXml(tmp(0), "WersjaUprawnien").Trim
+            WersjaGTmin = FindDataXml(tmp(0), "WersjaGTmin").Trim
+            WersjaGTmax = FindDataXml(tmp(0), "WersjaGTmax").Trim
+            WersjaUprawnien = FindDataXml(tmp(0), "WersjaUprawnien").Trim
             LNewUrl = FindDataXml(tmp(0), "URL").Trim
             LWWW = FindDataXml(tmp(0), "WWW").Trim
             LNewUrlMd5 = FindDataXml(tmp(0), "URLmd5").Trim
-            If IsNumeric(WersjaGTine) Then VersGTin = CInt(WersjaGTine)
-            If IsNumeric(WersjaGTinax) Then VersGTinx = CInt(WersjaGTinax)
+            If IsNumeric(WersjaGTmin) Then VersGTmin = CInt(WersjaGTmin)
+            If IsNumeric(WersjaGTmax) Then VersGTmax = CInt(WersjaGTmax)
             If IsNumeric(Vers) Then VersObj = CInt(Vers)
-            If IsNumeric(WersjauzrObj) Then VersuzrObj = CInt(WersjauzrObj)
+            If IsNumeric(WersjaUprawnien) Then VersUprawnien = CInt(WersjaUprawnien)
         Catch ex As Exception
             RetVal = False
         End Try
-        If RetVal AndAlso VersObj > 0 And VersGTin > 0 And VersGTinx > 0 And RetVal And VersDesc.Trim.Length > 0 And VersuzrObj > 0 Then
-            NewGTVersionMax = VersGTinx
-            NewGTVersionMin = VersGTin
+        If RetVal AndAlso VersObj > 0 And VersGTmin > 0 And VersGTmax > 0 And RetVal And VersDesc.Trim.Length > 0 And VersUprawnien > 0 Then
+            NewGTVersionMax = VersGTmax
+            NewGTVersionMin = VersGTmin
             NewProgramVersion = VersObj
-            NewProgramVersionRightsRequired = VersuzrObj
+            NewProgramVersionRightsRequired = VersUprawnien
             NewProgramVersionDescription = VersDesc
             ProgramUrlWWW = LWWW
             ProgramUrlUpdateFile = LNewUrl
@@ -405,7 +403,7 @@ Public Class UpdateProgramVersion
     End Function
 
     Public Function UpdateMainProgram(Optional ByVal KillOtherProcesName As String = "") As Boolean
-        Dim RetVl As Boolean = False
+        Dim RetVal As Boolean = False
         If Inited AndAlso Downloaded AndAlso DownloadedFileToUpdate(1) IsNot Nothing AndAlso DownloadedFileToUpdate(0) IsNot Nothing Then
             Try
                 For Each s In KillOtherProcesName.Split("|"c)
@@ -443,7 +441,7 @@ Public Class UpdateProgramVersion
 
             End Try
         End If
-        Return RetVl
+        Return RetVal
     End Function
 
     Public Sub OldProgramStarted()
