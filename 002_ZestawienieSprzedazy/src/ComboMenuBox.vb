@@ -284,9 +284,7 @@ Public Class ComboMenuBox
 			Next
 		Catch e
 
-#Disable Warning IDE1006 ' Style Naming Rule Violation: Naming rule violation: These words must not contain lower case characters: LOK
 			LOK = False
-#Enable Warning IDE1006 ' Style Naming Rule Violation: Naming rule violation: These words must not contain lower case characters: LOK
 		End Try
 
 		If LOK = True Then LOK = Dodaj(ListMenu, WybierzPozycje)
@@ -416,7 +414,7 @@ Public Class ComboMenuBox
 	''' <param name="WybierzNazwe"></param>
 	''' <param name="IkonaNazwy"></param>
 	''' <returns></returns>
-	Public Function Dodaj(Nazwa As [String], IdNazwy As Integer, Optional WybierzNazwe As Boolean = False,
+	Public Function Dodaj(Nazwa As String, IdNazwy As Integer, Optional WybierzNazwe As Boolean = False,
 						  Optional IkonaNazwy As Drawing.Bitmap = Nothing, Optional SkrotNazwy As String = "") As Boolean
 		Dim MenuNowaPozycja As New SMenuIitem
 
@@ -705,21 +703,21 @@ Public Class ComboMenuBox
 	''' </summary>
 	Private Sub MenuCheck(MenuPoz As ToolStripMenuItem, text As String)
 		Try
-			Dim LMnu As ContextMenuStrip
+			Dim Menu As ContextMenuStrip
 			Dim Id As Integer
 			Dim MaxSize As Size
 			Dim Nazwa As String
 			Dim LacznaSzerokosc As Integer
 
 			If MenuPoz IsNot Nothing Then
-				' This local LMnu is the menu that owns the item, not the field. Its Tag holds the
-				' one checked item, so the previous check can be cleared.
-				LMnu = CType(MenuPoz.Owner, ContextMenuStrip)
-				If LMnu.Tag IsNot Nothing Then
-					CType(LMnu.Tag, ToolStripMenuItem).Checked = False
+				' Menu is the menu that owns the item, not the field LMnu. Its Tag holds the one
+				' checked item, so the previous check can be cleared.
+				Menu = CType(MenuPoz.Owner, ContextMenuStrip)
+				If Menu.Tag IsNot Nothing Then
+					CType(Menu.Tag, ToolStripMenuItem).Checked = False
 				End If
 				MenuPoz.Checked = True
-				LMnu.Tag = MenuPoz
+				Menu.Tag = MenuPoz
 
 				If text IsNot Nothing AndAlso String.IsNullOrEmpty(text) = False Then
 					Nazwa = text
@@ -815,11 +813,10 @@ Public Class ComboMenuBox
 		LOpcjaDowolny = False
 		LOpcjaBrak = False
 		' Tag holds the item's Id, set when the item was created.
-		Dim LId As Integer = DirectCast(Item.Tag, Integer)
-		LWybranyId = LId
+		LWybranyId = DirectCast(Item.Tag, Integer)
 		LWybranaNazwa = Item.Text
 
-		MenuCheck(CType(sender, ToolStripMenuItem), Nothing)
+		MenuCheck(Item, Nothing)
 	End Sub
 
 End Class

@@ -84,7 +84,6 @@ Public Class GT_WyborDatyZst
     End Sub
 
     Public Function Init(ByVal LinkLabelWinForm As LinkLabel, ByVal OkresStartowy As enumWyborDatyOkresyZst, Optional ByVal TTToolTip As ToolTip = Nothing, Optional ByVal UkryjPrzedzial As Boolean = False) As Boolean
-        Dim res As Boolean
         Dim wynik As Boolean = True
 
         LToolTip = TTToolTip
@@ -373,11 +372,9 @@ Public Class GT_WyborDatyZst
             AktualnyWybor = OkresStartowy
         End If
 
-        res = wynik
-
         LInited = wynik
 
-        Return res
+        Return wynik
     End Function
 
     ''' <summary>
@@ -385,10 +382,9 @@ Public Class GT_WyborDatyZst
     ''' error, for reversed dates or an unknown period.
     ''' </summary>
     Public Function ZmienOkresWyswietlany(ByVal Okres As enumWyborDatyOkresyZst, Optional ByVal DataOd As Date = Nothing, Optional ByVal DataDo As Date = Nothing) As Boolean
-        Dim res As Boolean
         Dim wynik As Boolean = True
         Dim foInfo As System.Globalization.DateTimeFormatInfo = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat
-        Dim rozmiesc As String
+        Dim OpisPrzedzialow As String
 
         Select Case Okres
             Case enumWyborDatyOkresyZst.Nieokreslony
@@ -426,12 +422,12 @@ Public Class GT_WyborDatyZst
             Case enumWyborDatyOkresyZst.PrzedzialDat
                 LDataNieokreslona = False
                 LDataPrzedzialDat = True
-                rozmiesc = ""
+                OpisPrzedzialow = ""
                 For Each pd As strPrzedzialDat In PrzedzialDatLst
-                    rozmiesc &= dt2str(pd.DataOd, Daty2StrEnum.Dt2StrPolska) & " - " & dt2str(pd.DataDo, Daty2StrEnum.Dt2StrPolska) & NewLine(1)
+                    OpisPrzedzialow &= dt2str(pd.DataOd, Daty2StrEnum.Dt2StrPolska) & " - " & dt2str(pd.DataDo, Daty2StrEnum.Dt2StrPolska) & NewLine(1)
                 Next
                 If Not LUkryjPrzedzial Then
-                    MenuCheck(MnuDownPrzedzial, "Przedział dat", rozmiesc)
+                    MenuCheck(MnuDownPrzedzial, "Przedział dat", OpisPrzedzialow)
                 End If
             Case enumWyborDatyOkresyZst.DowolnyOkres
                 ' Equal dates are allowed and give a single day. Reversed dates report an error
@@ -458,9 +454,7 @@ Public Class GT_WyborDatyZst
                 wynik = False
         End Select
 
-        res = wynik
-
-        Return res
+        Return wynik
     End Function
 
     Public Sub Zakoncz()
@@ -595,7 +589,7 @@ Public Class GT_WyborDatyZst
 
     Private Sub MnuDownPrzedzial_Click(ByVal sender As System.Object, ByVal e As EventArgs)
         Dim fo As New fm_OkresyDat
-        Dim rozmiesc As String = ""
+        Dim OpisPrzedzialow As String = ""
 
         fo.Okresy = PrzedzialDatLst
 
@@ -611,9 +605,9 @@ Public Class GT_WyborDatyZst
 
             ' Each range becomes one tooltip line.
             For Each pd As strPrzedzialDat In PrzedzialDatLst
-                rozmiesc &= dt2str(pd.DataOd, Daty2StrEnum.Dt2StrPolska) & " - " & dt2str(pd.DataDo, Daty2StrEnum.Dt2StrPolska) & NewLine(1)
+                OpisPrzedzialow &= dt2str(pd.DataOd, Daty2StrEnum.Dt2StrPolska) & " - " & dt2str(pd.DataDo, Daty2StrEnum.Dt2StrPolska) & NewLine(1)
             Next
-            MenuCheck(MnuDownPrzedzial, "Przedział dat", rozmiesc)
+            MenuCheck(MnuDownPrzedzial, "Przedział dat", OpisPrzedzialow)
         End If
         fo.Close()
         fo.Dispose()

@@ -117,7 +117,6 @@ Public Class Wybor_Opcji
         StrPoleNazwyLink = "TekstLinka"
 
 
-        If LBOpcjaBrak Then LBOpcjaBrak = LBOpcjaBrak
 
         If OpcjaDowolna Then
             Wiersz = DTDaneOpcji.NewRow
@@ -306,13 +305,13 @@ Public Class Wybor_Opcji
     Public Function ZaznaczNazwy(NazwySplitString As String, Optional WedlugNazwyDoLinka As Boolean = False) As Boolean
         Dim i As Integer
         Dim ArNazwy() As String
-        Dim NazwaPlenta As String
+        Dim NazwaPola As String
 
         If LInited Then
             If WedlugNazwyDoLinka Then
-                NazwaPlenta = StrPoleNazwyLink
+                NazwaPola = StrPoleNazwyLink
             Else
-                NazwaPlenta = StrNazwaPole
+                NazwaPola = StrNazwaPole
             End If
 
             ' Names are separated by Chr(253), the same separator the StrToSplit properties
@@ -322,7 +321,7 @@ Public Class Wybor_Opcji
             For i = 0 To ArNazwy.Length - 1
                 If Not String.IsNullOrEmpty(ArNazwy(i)) Then
                     For Each Wiersz As DataRow In DTDaneOpcji.Rows
-                        If StrComp(Wiersz.Item(NazwaPlenta), ArNazwy(i)) = 0 Then
+                        If StrComp(Wiersz.Item(NazwaPola), ArNazwy(i)) = 0 Then
                             LrWybraneId.Add(Wiersz.Item(StrIDPole))
                         End If
                     Next
@@ -551,12 +550,12 @@ Public Class Wybor_Opcji
     Public ReadOnly Property ZaznaczoneIdSQLStr() As String
         Get
             Dim ZwrotStr As String = ""
-            Dim Zwracanie As String = "", IDStr As String
+            Dim Separator As String = "", IDStr As String
 
             For Each ZID In LrWybraneId
-                Zwracanie = IIf(ZwrotStr.Length = 0, "", ", ")
+                Separator = IIf(ZwrotStr.Length = 0, "", ", ")
                 IDStr = ZID.ToString
-                ZwrotStr = ZwrotStr & Zwracanie & IDStr
+                ZwrotStr = ZwrotStr & Separator & IDStr
             Next
             Return ZwrotStr
         End Get
@@ -568,12 +567,12 @@ Public Class Wybor_Opcji
     Public ReadOnly Property WszystkieIdSQLStr() As String
         Get
             Dim ZwrotStr As String = ""
-            Dim Zwracanie As String = ""
+            Dim Separator As String = ""
 
             If LInited Then
                 For Nr As Integer = 0 To DTDaneOpcji.Rows.Count - 1
-                    Zwracanie = IIf(ZwrotStr.Length = 0, "", ", ")
-                    ZwrotStr = ZwrotStr & Zwracanie & DTDaneOpcji.Rows(Nr).Item(StrIDPole).ToString
+                    Separator = IIf(ZwrotStr.Length = 0, "", ", ")
+                    ZwrotStr = ZwrotStr & Separator & DTDaneOpcji.Rows(Nr).Item(StrIDPole).ToString
                 Next
             End If
 
@@ -599,13 +598,13 @@ Public Class Wybor_Opcji
     Public ReadOnly Property WszystkieIdStrToSplit() As String
         Get
             Dim ZwrotStr As String = ""
-            Dim Zwracanie As String
+            Dim Separator As String
 
             Dim i As Integer
 
             For i = 0 To DTDaneOpcji.Rows.Count - 1
-                Zwracanie = IIf(ZwrotStr.Length = 0, "", Chr(253))
-                ZwrotStr = ZwrotStr & Zwracanie & DTDaneOpcji.Rows(i).Item(StrIDPole).ToString
+                Separator = IIf(ZwrotStr.Length = 0, "", Chr(253))
+                ZwrotStr = ZwrotStr & Separator & DTDaneOpcji.Rows(i).Item(StrIDPole).ToString
             Next
 
             Return ZwrotStr
@@ -614,11 +613,11 @@ Public Class Wybor_Opcji
 
     Public ReadOnly Property ZaznaczoneIdStrToSplit() As String
         Get
-            Dim ZwrotStr As String = "", Zwracanie As String
+            Dim ZwrotStr As String = "", Separator As String
 
-            For Each Wiersz In LrWybraneId
-                Zwracanie = IIf(ZwrotStr.Length = 0, "", Chr(253))
-                ZwrotStr = ZwrotStr & Zwracanie & Wiersz.ToString
+            For Each ZID In LrWybraneId
+                Separator = IIf(ZwrotStr.Length = 0, "", Chr(253))
+                ZwrotStr = ZwrotStr & Separator & ZID.ToString
             Next
             Return ZwrotStr
         End Get
@@ -666,7 +665,7 @@ Public Class Wybor_Opcji
     End Sub
 
     Private Sub ZrobTekstLinka()
-        Dim StrTekstLinka As String = "", LinkTekst As String = ""
+        Dim StrTekstLinka As String = "", TekstPodpowiedzi As String = ""
         Dim NewSize As Size
 
         ' Text and tooltip follow the table's row order, not the order in which IDs were selected.
@@ -675,14 +674,14 @@ Public Class Wybor_Opcji
             If LrWybraneId.Contains(row.Item(StrIDPole)) Then
                 ' TekstLinkaBezSpacji switches the separator between "," and ", ".
                 StrTekstLinka = StrTekstLinka + IIf(StrTekstLinka.Length > 0, "," & IIf(TekstLinkaBezSpacji = True, "", " "), "") & row.Item(StrPoleNazwyLink).ToString.Trim
-                LinkTekst = LinkTekst + IIf(LinkTekst.Length > 0, Environment.NewLine, "") & row.Item(StrNazwaPole).ToString.Trim
+                TekstPodpowiedzi = TekstPodpowiedzi + IIf(TekstPodpowiedzi.Length > 0, Environment.NewLine, "") & row.Item(StrNazwaPole).ToString.Trim
             End If
         Next
 
         ' An empty selection shows "Wybierz" and an empty tooltip.
         If LrWybraneId.Count = 0 Then
             StrTekstLinka = "Wybierz"
-            LinkTekst = ""
+            TekstPodpowiedzi = ""
         End If
 
         ' MaximumSize is cleared for a moment so AutoSize measures the full text. If it is wider
@@ -698,7 +697,7 @@ Public Class Wybor_Opcji
             lnk.MaximumSize = NewSize
 
         End If
-        If TTTip IsNot Nothing Then TTTip.SetToolTip(lnk, LinkTekst)
+        If TTTip IsNot Nothing Then TTTip.SetToolTip(lnk, TekstPodpowiedzi)
 
         StrLinkTekst = StrTekstLinka
         lnk.Text = StrTekstLinka & " ▼"

@@ -1,7 +1,6 @@
 Public Class Wybor_OpcjiKhTw
 
-    Public Delegate Sub PoZmianieWyboruOpcjiEventHandler()
-    Public Event PoZmianieWyboruOpcji As PoZmianieWyboruOpcjiEventHandler
+    Public Event PoZmianieWyboruOpcji()
 
     Private lnk As LinkLabel = Nothing
     Private DTDaneOpcji As New DataTable
@@ -135,8 +134,8 @@ Public Class Wybor_OpcjiKhTw
         Get
             Dim strRet As String = ""
             If LInited Then
-                For XY As Integer = 0 To DTDaneOpcji.Rows.Count - 1
-                    strRet += IIf(strRet.Length = 0, "", ", ") + DTDaneOpcji.Rows(XY)(StrIDPole).ToString
+                For Nr As Integer = 0 To DTDaneOpcji.Rows.Count - 1
+                    strRet += IIf(strRet.Length = 0, "", ", ") + DTDaneOpcji.Rows(Nr)(StrIDPole).ToString
                 Next
             End If
             Return strRet
@@ -147,9 +146,9 @@ Public Class Wybor_OpcjiKhTw
         Get
             Dim XArr() As Integer = {}
             If LInited Then
-                For XY As Integer = 0 To DTDaneOpcji.Rows.Count - 1
-                    ReDim Preserve XArr(XY)
-                    XArr(XY) = CType(DTDaneOpcji.Rows(XY)(StrIDPole), Integer)
+                For Nr As Integer = 0 To DTDaneOpcji.Rows.Count - 1
+                    ReDim Preserve XArr(Nr)
+                    XArr(Nr) = CType(DTDaneOpcji.Rows(Nr)(StrIDPole), Integer)
                 Next
             End If
             Return XArr
@@ -159,8 +158,8 @@ Public Class Wybor_OpcjiKhTw
     ReadOnly Property WszystkieIdStrToSplit As String
         Get
             Dim T As String = ""
-            For XY As Integer = 0 To DTDaneOpcji.Rows.Count - 1
-                T += IIf(T.Length = 0, "", Chr(253)) + DTDaneOpcji.Rows(XY)(StrIDPole).ToString
+            For Nr As Integer = 0 To DTDaneOpcji.Rows.Count - 1
+                T += IIf(T.Length = 0, "", Chr(253)) + DTDaneOpcji.Rows(Nr)(StrIDPole).ToString
             Next
             Return T
         End Get
@@ -242,8 +241,8 @@ Public Class Wybor_OpcjiKhTw
                   Optional OpcjaBrak As Boolean = False, Optional TTToolTip As ToolTip = Nothing,
                   Optional PoleNazwyDoLinka As String = Nothing) As Boolean
         Dim LRet As Boolean = False
-        Dim Str As String
-        Dim StrOrder As String
+        Dim SqlStr As String
+        Dim SqlBazowy As String
         Dim DtTmp As New Data.DataTable
         StrNazwaOkna = NazwaOkna
         LBOpcjaDowolny = OpcjaDowolna
@@ -267,38 +266,38 @@ Public Class Wybor_OpcjiKhTw
         LAktywny = Aktywny
 
         If RodzajListy = enumRodzajListy.Kontrahenci Then
-            StrOrder = "SELECT TOP 100000000 kh_id, adr_Nazwa+' ('+kh_Symbol+')' as kh_nazwasymbol, kh_symbol, adr_NazwaPelna, adr_Nazwa" &
+            SqlBazowy = "SELECT TOP 100000000 kh_id, adr_Nazwa+' ('+kh_Symbol+')' as kh_nazwasymbol, kh_symbol, adr_NazwaPelna, adr_Nazwa" &
                 " FROM dbo.kh__Kontrahent K INNER JOIN dbo.adr__Ewid A ON (A.adr_TypAdresu=1 AND A.adr_IdObiektu=K.kh_id)" &
                 " WHERE kh_jednorazowy=0" & If(String.IsNullOrEmpty(SqlWhereOptional.Trim), "", " AND " & SqlWhereOptional)
         Else
-            StrOrder = "SELECT TOP 100000000 tw_id, tw_nazwa+' ('+tw_symbol+')' as tw_nazwasymbol, tw_nazwa, tw_symbol, tw_Opis" &
+            SqlBazowy = "SELECT TOP 100000000 tw_id, tw_nazwa+' ('+tw_symbol+')' as tw_nazwasymbol, tw_nazwa, tw_symbol, tw_Opis" &
                 " FROM dbo.tw__Towar" &
                 " WHERE 1=1" & If(String.IsNullOrEmpty(SqlWhereOptional.Trim), "", " AND " & SqlWhereOptional)
         End If
         ' Kept for the list window opened on click, which gets the same filter.
         LSqlWhereOptional = SqlWhereOptional
 
-        If sql_Select(SqlConn, True, DtTmp, StrOrder, "Błąd odczytu danych dla opcji " & NazwaOkna,
+        If sql_Select(SqlConn, True, DtTmp, SqlBazowy, "Błąd odczytu danych dla opcji " & NazwaOkna,
                   Nothing, 1500, Nothing) Then
 
             ' Column names come from the first query (kh_id/kh_nazwasymbol or
             ' tw_id/tw_nazwasymbol), and the second query is built from them, so column order in
-            ' StrOrder matters.
+            ' SqlBazowy matters.
             StrIDPole = DtTmp.Columns(0).ColumnName
             StrNazwaPole = DtTmp.Columns(1).ColumnName
             If String.IsNullOrEmpty(PoleNazwyDoLinka) Then StrPoleNazwyLink = Me.StrNazwaPole.Trim Else StrPoleNazwyLink = PoleNazwyDoLinka.Trim
-            Str = "SELECT * FROM (SELECT " & StrIDPole & "," & StrNazwaPole & ", " & StrPoleNazwyLink & " as TekstLinka" & " FROM (" & StrOrder & ") AS GTMP"
+            SqlStr = "SELECT * FROM (SELECT " & StrIDPole & "," & StrNazwaPole & ", " & StrPoleNazwyLink & " as TekstLinka" & " FROM (" & SqlBazowy & ") AS GTMP"
             ' UNION also drops duplicate rows, and each added row must supply the three columns of
             ' the inner select: id, name and TekstLinka.
-            If OpcjaDowolna Then Str += " UNION SELECT -1, " & "'(" & NazwaOpcjiDowolna.Trim.Replace("'", "''") & ")', '(" & NazwaOpcjiDowolna.Trim.Replace("'", "''") & ")'"
-            If OpcjaBrak Then Str += "  UNION SELECT 0, '(brak)', '(brak)' "
+            If OpcjaDowolna Then SqlStr += " UNION SELECT -1, " & "'(" & NazwaOpcjiDowolna.Trim.Replace("'", "''") & ")', '(" & NazwaOpcjiDowolna.Trim.Replace("'", "''") & ")'"
+            If OpcjaBrak Then SqlStr += "  UNION SELECT 0, '(brak)', '(brak)' "
             ' Sort key is the id itself for ids <= 0 and 1 for real rows, so the "(dowolna)" row
             ' (-1) comes first, "(brak)" (0) second, then items. For ids -1, 0, 57 the keys are
             ' -1, 0, 1.
-            Str += ") GT ORDER BY CASE WHEN " & StrIDPole & "<=0 THEN " & StrIDPole & " ELSE 1 END"
-            If SqlNameSort Then Str += ", " & StrNazwaPole
+            SqlStr += ") GT ORDER BY CASE WHEN " & StrIDPole & "<=0 THEN " & StrIDPole & " ELSE 1 END"
+            If SqlNameSort Then SqlStr += ", " & StrNazwaPole
 
-            If sql_Select(SqlConn, True, DTDaneOpcji, Str, "Błąd odczytu danych dla opcji: " & NazwaOkna,
+            If sql_Select(SqlConn, True, DTDaneOpcji, SqlStr, "Błąd odczytu danych dla opcji: " & NazwaOkna,
                       Nothing, 1500, Nothing) Then
 
                 lnk = LinkLabelWinForm
@@ -515,14 +514,14 @@ Public Class Wybor_OpcjiKhTw
         Dim TmpLId As New List(Of Integer)
 
         For Each CndId As Integer In LrWybraneId
-            Dim LCi As Boolean = TmpLId.Contains(CndId)
-            If LCi = False Then
+            Dim Istnieje As Boolean = TmpLId.Contains(CndId)
+            If Istnieje = False Then
                 For Each Row As DataRow In DTDaneOpcji.Rows
                     If Row.Item(Me.StrIDPole) = CndId Then
-                        LCi = True
+                        Istnieje = True
                     End If
                 Next
-                If LCi Then TmpLId.Add(CndId)
+                If Istnieje Then TmpLId.Add(CndId)
             End If
         Next
         Me.LrWybraneId = TmpLId
@@ -555,13 +554,13 @@ Public Class Wybor_OpcjiKhTw
         ' than the limit, a count such as "Wybrano: 12" is shown instead. The limit is then put
         ' back.
         If lnk.MaximumSize.Width > 0 Then
-            Dim lz_size As System.Drawing.Size = lnk.MaximumSize
+            Dim LSize As System.Drawing.Size = lnk.MaximumSize
             lnk.MaximumSize = New System.Drawing.Size(0, 0)
             lnk.Text = LTekstDoWyswietlenia & " ▼"
-            If lnk.Width > lz_size.Width Then
+            If lnk.Width > LSize.Width Then
                 LTekstDoWyswietlenia = "Wybrano: " & LrWybraneId.Count.ToString
             End If
-            lnk.MaximumSize = lz_size
+            lnk.MaximumSize = LSize
         End If
         If TTTip Is Nothing = False Then
             TTTip.SetToolTip(lnk, LToolTip)
@@ -639,8 +638,8 @@ Public Class Wybor_OpcjiKhTw
         Dim itmp As Integer
         ReDim Arr(-1)
 
-        For XH As Integer = 0 To Arrtemp.Length - 1
-            If Integer.TryParse(Arrtemp(XH), itmp) Then
+        For Nr As Integer = 0 To Arrtemp.Length - 1
+            If Integer.TryParse(Arrtemp(Nr), itmp) Then
                 ReDim Preserve Arr(Arr.Length)
                 Arr(Arr.Length - 1) = itmp
             End If
@@ -655,8 +654,8 @@ Public Class Wybor_OpcjiKhTw
         Dim Lid As New List(Of Integer)
         Dim Arrtemp As String() = IDSplitString.Split(Chr(253))
         Dim itmp As Integer
-        For XH As Integer = 0 To Arrtemp.Length - 1
-            If Integer.TryParse(Arrtemp(XH), itmp) Then
+        For Nr As Integer = 0 To Arrtemp.Length - 1
+            If Integer.TryParse(Arrtemp(Nr), itmp) Then
                 Lid.Add(itmp)
             End If
         Next
@@ -674,11 +673,11 @@ Public Class Wybor_OpcjiKhTw
         For iTmp As Integer = 0 To Arr.Length - 1
             If IsNumeric(Arr(iTmp)) Then
                 Try
-                    Dim Lt As Integer = CInt(Val(Arr(iTmp)))
+                    Dim TmpId As Integer = CInt(Val(Arr(iTmp)))
                     If strRet.Length > 0 Then
-                        strRet += ", " & Lt.ToString
+                        strRet += ", " & TmpId.ToString
                     Else
-                        strRet += Lt.ToString
+                        strRet += TmpId.ToString
                     End If
                 Catch ex As Exception
                 End Try

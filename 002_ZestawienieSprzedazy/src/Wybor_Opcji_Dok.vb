@@ -262,7 +262,6 @@ Public Class Wybor_Opcji_Dok
         StrNazwaPole = "Nazwa"
         StrPoleNazwyLink = "TekstLinka"
 
-        If LBOpcjaBrak Then LBOpcjaBrak = LBOpcjaBrak
         ' The "any" row is added before the "none" row, so both precede the real options.
         If OpcjaDowolna Then
             Dim dr As DataRow
