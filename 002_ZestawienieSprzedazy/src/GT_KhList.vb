@@ -568,7 +568,7 @@ Public Class GT_KhList
         DtKh.DefaultView.RowFilter = ""
     End Sub
     '
-    Private Sub tx_F8_TextChanged(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
+    Private Sub tx_F8_KeyDown(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
         ' Handles KeyDown of tx_F8. SuppressKeyPress stops Enter and Esc from reaching the text
         ' box.
         If e.KeyCode = Keys.Enter Then

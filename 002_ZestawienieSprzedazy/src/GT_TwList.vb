@@ -228,7 +228,7 @@ Public Class GT_TwList
         DtTw.DefaultView.RowFilter = ""
     End Sub
 
-    Private Sub tx_F8_TextChanged(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
+    Private Sub tx_F8_KeyDown(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
         ' Rozpoznanie treści filtru przez kliknięcie Enter
         If e.KeyCode = Keys.Enter Then
             ' SuppressKeyPress keeps Enter and Esc from being processed further by the text box.

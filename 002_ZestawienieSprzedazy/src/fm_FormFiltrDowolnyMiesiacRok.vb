@@ -43,9 +43,9 @@ Partial Public Class fm_FormFiltrDowolnyMiesiacRok
             'ustawiam nowe pozycje kontrolek
             Me.num_rok.Location = New Point(Me.num_rok.Location.X - 100, Me.num_rok.Location.Y)
             Me.bt_OK.Location = New Point(Me.lk_mc.Location.X, Me.bt_OK.Location.Y)
-            Me.bt_Anuluj.Location = New Drawing.Size(Me.lk_mc.Location.X + Me.bt_OK.Size.Width + 15, Me.bt_Anuluj.Location.Y)
+            Me.bt_Anuluj.Location = New Point(Me.lk_mc.Location.X + Me.bt_OK.Size.Width + 15, Me.bt_Anuluj.Location.Y)
             Me.lk_mc.Location = New Point(Me.lk_mc.Location.X + 30, Me.lk_mc.Location.Y)
-            Me.ClientSize = New Point(Me.ClientSize.Width - 70, Me.ClientSize.Height)
+            Me.ClientSize = New Size(Me.ClientSize.Width - 70, Me.ClientSize.Height)
 
         End If
 

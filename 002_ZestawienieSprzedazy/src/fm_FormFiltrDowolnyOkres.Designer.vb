@@ -91,7 +91,7 @@ Partial Public Class fm_FormFiltrDowolnyOkres
         Me.lk_dt1.TabIndex = 0
         Me.lk_dt1.Text = "Data początkowa:"
         '
-        'Form2
+        'fm_FormFiltrDowolnyOkres
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -104,7 +104,7 @@ Partial Public Class fm_FormFiltrDowolnyOkres
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = "Form2"
+        Me.Name = "fm_FormFiltrDowolnyOkres"
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent

@@ -19,10 +19,10 @@ Public Class fm_OtworzSzablonZestawienia
         dgv.DataSource = Nothing
         dgv.Rows.Clear()
         dgv.Columns.Clear()
-        Dim blad As Boolean = sql_Select(Form1.Myconn.SqlConn, True, DTZest, "SELECT konf_id, konf_konfId, konf_str1 FROM dbo.ralsaza_konfiguracja" &
+        Dim OdczytOK As Boolean = sql_Select(Form1.Myconn.SqlConn, True, DTZest, "SELECT konf_id, konf_konfId, konf_str1 FROM dbo.ralsaza_konfiguracja" &
         " WHERE konf_PrgId=13 AND konf_KonfId>14 ORDER BY konf_str1", "Bład odczytu danych zapisanych zestawień", Nothing, 1500, Nothing)
         ' The grid is bound and its columns set up only when sql_Select returns True.
-        If blad = True Then
+        If OdczytOK = True Then
             dgv.DataSource = DTZest
             dgv.Columns("konf_str1").HeaderText = "Nazwa szablonu zestawienia"
             dgv.Columns("konf_str1").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
@@ -30,7 +30,7 @@ Public Class fm_OtworzSzablonZestawienia
             dgv.Columns("konf_konfId").Visible = False
             dgv.Columns("konf_id").Visible = False
         End If
-        LoadZest = blad
+        LoadZest = OdczytOK
     End Function
 
     Private Sub bt_kasuj_Click(sender As Object, e As EventArgs) Handles bt_kasuj.Click
@@ -64,7 +64,7 @@ Public Class fm_OtworzSzablonZestawienia
         Me.Close()
     End Sub
 
-    Private Sub dgv_CellClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgv.CellMouseDoubleClick
+    Private Sub dgv_CellMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgv.CellMouseDoubleClick
         ' Negative indexes come from header clicks and are skipped.
         If PrgInit = True AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso Not IsDBNull(dgv.Rows(e.RowIndex).Cells("konf_Id").Value) Then
             IDKonfiguracji = dgv.Rows(e.RowIndex).Cells("konf_konfId").Value

@@ -29,7 +29,7 @@ Public Class fm_wybor_opcji
         End If
     End Sub
 
-    Private Sub tx_F8_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tx_F8.KeyDown
+    Private Sub tx_F8_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tx_F8.KeyDown
         If e.KeyCode = Keys.Enter Then
             ' This keeps Enter and Escape from being handled further after the filter acts on
             ' them.

@@ -171,7 +171,7 @@ Partial Class fm_wybor_opcji_Dok
         Me.lk_ZaznaczenieZK.AutoSize = True
         Me.lk_ZaznaczenieZK.LinkColor = System.Drawing.Color.Blue
         Me.lk_ZaznaczenieZK.Location = New System.Drawing.Point(190, 238)
-        Me.lk_ZaznaczenieZK.Name = "lk_Zaznaczenie"
+        Me.lk_ZaznaczenieZK.Name = "lk_ZaznaczenieZK"
         Me.lk_ZaznaczenieZK.Size = New System.Drawing.Size(68, 13)
         Me.lk_ZaznaczenieZK.TabIndex = 4
         Me.lk_ZaznaczenieZK.TabStop = True
@@ -267,7 +267,7 @@ Partial Class fm_wybor_opcji_Dok
         Me.MnuPF8.Size = New System.Drawing.Size(181, 22)
         Me.MnuPF8.Text = "Filtruj (F8)"
         '
-        'Form2
+        'fm_wybor_opcji_Dok
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -279,7 +279,7 @@ Partial Class fm_wybor_opcji_Dok
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.MinimumSize = New System.Drawing.Size(324, 170)
-        Me.Name = "Form2"
+        Me.Name = "fm_wybor_opcji_Dok"
         Me.KeyPreview = True
         Me.ShowIcon = False
         Me.ShowInTaskbar = False

@@ -40,7 +40,7 @@ Public Class fm_wybor_opcji_Dok
     ''' Enter applies the filter and Escape closes it. SuppressKeyPress keeps the key from reaching
     ''' the text box.
     ''' </summary>
-    Private Sub tx_F8_TextChanged(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
+    Private Sub tx_F8_KeyDown(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             bt_F8_OK_Click(Nothing, Nothing)
@@ -56,9 +56,9 @@ Public Class fm_wybor_opcji_Dok
     ''' the rows now visible are also saved first and checked again afterwards.
     ''' </summary>
     Private Sub bt_F8_OK_Click(sender As Object, e As EventArgs) Handles bt_F8_OK.Click
-        Dim Lzaznczenie As New List(Of Integer)
+        Dim Lzaznaczenie As New List(Of Integer)
         For y = 0 To DTDane.Rows.Count - 1
-            If chl_opcje.GetItemChecked(y) Then Lzaznczenie.Add(DTDane.Rows(y)(IDPole))
+            If chl_opcje.GetItemChecked(y) Then Lzaznaczenie.Add(DTDane.Rows(y)(IDPole))
         Next
         InitOK = False
 
@@ -70,14 +70,14 @@ Public Class fm_wybor_opcji_Dok
         InitOK = True
 
         For y = 0 To DTDane.Rows.Count - 1
-            If Lzaznczenie.Contains(DTDane.Rows(y)(IDPole)) Then chl_opcje.SetItemChecked(y, True)
+            If Lzaznaczenie.Contains(DTDane.Rows(y)(IDPole)) Then chl_opcje.SetItemChecked(y, True)
         Next
     End Sub
 
     Private Sub bt_F8_Zamknij_Click(sender As Object, e As EventArgs) Handles bt_F8_Zamknij.Click
-        Dim Lzaznczenie As New List(Of Integer)
+        Dim Lzaznaczenie As New List(Of Integer)
         For y = 0 To DTDane.Rows.Count - 1
-            If chl_opcje.GetItemChecked(y) Then Lzaznczenie.Add(DTDane.Rows(y)(IDPole))
+            If chl_opcje.GetItemChecked(y) Then Lzaznaczenie.Add(DTDane.Rows(y)(IDPole))
         Next
         InitOK = False
         DTDaneOrg.DefaultView.RowFilter = ""
@@ -92,13 +92,13 @@ Public Class fm_wybor_opcji_Dok
         InitOK = True
 
         For y = 0 To DTDane.Rows.Count - 1
-            If Lzaznczenie.Contains(DTDane.Rows(y)(IDPole)) Then chl_opcje.SetItemChecked(y, True)
+            If Lzaznaczenie.Contains(DTDane.Rows(y)(IDPole)) Then chl_opcje.SetItemChecked(y, True)
         Next
     End Sub
 
     Private Sub lk_Zaznaczenie_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lk_Zaznaczenie.LinkClicked
-        Dim Xsend As LinkLabel = CType(sender, LinkLabel)
-        MnuZaznacz.Show(Xsend, 0, Xsend.Height)
+        Dim LK As LinkLabel = CType(sender, LinkLabel)
+        MnuZaznacz.Show(LK, 0, LK.Height)
     End Sub
 
     Private Sub lk_ZaznaczenieSp_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lk_ZaznaczenieSp.LinkClicked

@@ -1,8 +1,7 @@
 Public Class fm_zdjecie
 
     Dim LWinDrag As Boolean = False
-    Dim _offset As System.Drawing.Point
-    Dim _start_point As Object = New Point(0, 0)
+    Dim _start_point As Point = New Point(0, 0)
 
 
     ''' <summary>
