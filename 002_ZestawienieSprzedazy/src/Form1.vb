@@ -962,7 +962,7 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Funkcja powinna rozpisaæ podany zakres dat na okresy
+    ''' Funkcja powinna rozpisać podany zakres dat na okresy
     ''' </summary>
     ''' <param name="DataOd"></param>
     ''' <param name="DataDo"></param>

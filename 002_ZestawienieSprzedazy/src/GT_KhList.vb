@@ -562,7 +562,7 @@ Public Class GT_KhList
         End If
     End Sub
     '
-    Private Sub tx_F8_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
+    Private Sub bt_F8_Czysc_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
         ' Handles bt_F8_Czysc: it clears the text and the filter but leaves the bar open.
         tx_F8.Text = ""
         DtKh.DefaultView.RowFilter = ""

@@ -221,7 +221,7 @@ Public Class GT_TwList
         If PrgInit Then UstawDGV()
     End Sub
 
-    Private Sub tx_F8_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
+    Private Sub bt_F8_Czysc_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
         ' Czyszczenie treśći filtru
         tx_F8.Text = ""
         ' The text and row filter are cleared, but the panel stays open.
