@@ -113,15 +113,15 @@ Public Class GT_COM
 
 
             ' polaczenie jako SQLconnection
-            Dim cmd As String = "server=" + LStruct.SqlSrv + ";" + IIf(LStruct.WinAuth, "Integrated Security=SSPI", "uid=" + LStruct.SqlLogin + ";pwd=" + LStruct.SqlHaslo) + ";Connection Timeout=0;" + "database=" + LStruct.SqlBaza
+            Dim SqlConnStr As String = "server=" + LStruct.SqlSrv + ";" + IIf(LStruct.WinAuth, "Integrated Security=SSPI", "uid=" + LStruct.SqlLogin + ";pwd=" + LStruct.SqlHaslo) + ";Connection Timeout=0;" + "database=" + LStruct.SqlBaza
             ' Connection Timeout=0 in the string above makes Open wait without limit.
-            Dim strSQLConn As New SqlConnection(cmd)
-            If strSQLConn.State <> ConnectionState.Open Then strSQLConn.Open()
+            Dim SqlConn As New SqlConnection(SqlConnStr)
+            If SqlConn.State <> ConnectionState.Open Then SqlConn.Open()
 
-            ' The language setting runs before the connection is stored. On failure SqlConn
-            ' stays empty and InitOK stays False.
-            If Not Wspolne_RALSAZA.sql_Exec(strSQLConn, True, ATS, "Błąd inicjalizacji połączenia SQL", Nothing, Nothing, 1500) Then Return LStruct
-            LStruct.SqlConn = strSQLConn
+            ' The language setting runs before the connection is stored. On failure
+            ' LStruct.SqlConn stays empty and InitOK stays False.
+            If Not Wspolne_RALSAZA.sql_Exec(SqlConn, True, ATS, "Błąd inicjalizacji połączenia SQL", Nothing, Nothing, 1500) Then Return LStruct
+            LStruct.SqlConn = SqlConn
             LStruct.InitOK = True
 
         Catch ex As Exception
