@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-' Shared module of the program (002) and the plug-in (001, linked from here): messages, SQL helpers,
+' Shared module of the program and the plug-in (which links it from here): messages, SQL helpers,
 ' date/text conversions and the ERP look-ups the callers need. Each part compiles it into its own root
 ' namespace, where its callers find it as Wspolne_RALSAZA.
 
