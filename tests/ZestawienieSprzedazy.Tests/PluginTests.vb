@@ -5,7 +5,7 @@ Imports ZestManLib
 Imports ZestawienieSprzedazy_COM
 
 ''' <summary>
-''' Tests of the plug-in 001. GTConnection needs the SQL Server stand-in (stubs/start-standin).
+''' Tests of the plug-in. GTConnection needs the SQL Server stand-in (stubs/start-standin).
 ''' </summary>
 Public Class PluginTests
 

@@ -8,7 +8,7 @@ Public Class StartTests
         f.Close()
     End Sub
 
-    ''' <summary>The argument as 001's ZestawienieSprzedazGT.Wykonaj builds it: each slot followed by Chr(254), then Str2Hex.</summary>
+    ''' <summary>The argument as the plug-in's ZestawienieSprzedazGT.Wykonaj builds it: each slot followed by Chr(254), then Str2Hex.</summary>
     Private Shared Function ArgumentCOM(ParamArray sloty() As String) As String
         Dim s As String = ""
         For Each slot As String In sloty

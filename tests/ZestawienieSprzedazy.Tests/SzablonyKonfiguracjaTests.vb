@@ -260,7 +260,7 @@ Public Class SzablonyKonfiguracjaTests
 
     ''' <summary>
     ''' Form1_Shown ends the process after refusing a user, so the program runs as a child process started as the plug-in
-    ''' starts it (001's ZestawienieSprzedazGT.Wykonaj: the nine Chr(254)-terminated slots in hex, then "TzG3"), on this
+    ''' starts it (ZestawienieSprzedazGT.Wykonaj: the nine Chr(254)-terminated slots in hex, then "TzG3"), on this
     ''' display. The stored list allows user 2 only. A refused start shows "Błąd" first and ends once it is answered; an
     ''' allowed one goes on to the trial notice ("Informacja"), and the child is then stopped.
     ''' </summary>
