@@ -44,9 +44,7 @@ Public Class DataGridPrinter
         Kolumny = Grid.Columns.Cast(Of DataGridViewColumn).Where(Function(k) k.Visible).OrderBy(Function(k) k.DisplayIndex).ToList
         NrWiersza = 0
         If ProgressBar IsNot Nothing Then
-            ProgressBar.Minimum = 0
-            ProgressBar.Maximum = Math.Max(1, Grid.Rows.Count)
-            ProgressBar.Value = 0
+            ProgressBar.Value = ProgressBar.Minimum
             ProgressBar.Visible = True
         End If
     End Sub
@@ -129,7 +127,8 @@ Public Class DataGridPrinter
                 y += wys
             End If
             NrWiersza += 1
-            If ProgressBar IsNot Nothing Then ProgressBar.Value = Math.Min(NrWiersza, ProgressBar.Maximum)
+            ' Postęp w zakresie, który pasek już ma: jego właściciel dalej liczy na nim w swojej skali.
+            If ProgressBar IsNot Nothing Then ProgressBar.Value = ProgressBar.Minimum + (ProgressBar.Maximum - ProgressBar.Minimum) * NrWiersza \ Grid.Rows.Count
         End While
         e.HasMorePages = False
     End Sub
